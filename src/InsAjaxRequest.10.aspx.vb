@@ -5,9 +5,9 @@ Imports System.Text.RegularExpressions
 Imports System
 Imports System.Web
 Imports System.Web.Services
-Imports Cylaza.Sysatro.CAS
-Imports Cylaza.Sysatro.CAS.Core
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS
+Imports Cylaza.Mediware.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
 Imports System.Dynamic
 Imports System.Web.ui
 Imports System.Security.Cryptography
@@ -22,7 +22,7 @@ Partial Public Class InsAjaxRequest
 
         Dim obj As New GenFunction
         Dim dt, dt1 As DataTable
-        Dim ESBLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
+        Dim ESBLL As New Cylaza.Mediware.CAS.Domain.InsuranceBLL
         Dim strHTML As New StringBuilder
         Dim Fdate, Tdate, Tto As DateTime
         Dim arr1 = New Object
@@ -109,7 +109,7 @@ Partial Public Class InsAjaxRequest
         Dim obj As New GenFunction
         Dim dt As DataTable
         Dim dt1 As DataTable
-        Dim ESBLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
+        Dim ESBLL As New Cylaza.Mediware.CAS.Domain.InsuranceBLL
         Dim strHTML As New StringBuilder
         Dim Fdate, Tdate, Tto As DateTime
         Dim arr1 = New Object
@@ -207,26 +207,26 @@ Partial Public Class InsAjaxRequest
     End Sub
     Private Sub INS_GetClaimFiles(fdte As String, tdte As String)
         Dim obj As New GenFunction
-        Dim objInv As Cylaza.Sysatro.CAS.Domain.InvestigationBLL
-        Dim objESCbl As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
-        Dim objHospSetupdto As Cylaza.Sysatro.CAS.Core.HospitalSettingsDto
-        Dim OPBLL As New Cylaza.Sysatro.CAS.Domain.OutPatientBLL
-        Dim AppBLL As New Cylaza.Sysatro.CAS.Domain.AppointmentBLL
+        Dim objInv As Cylaza.Mediware.CAS.Domain.InvestigationBLL
+        Dim objESCbl As New Cylaza.Mediware.CAS.Domain.InsuranceBLL
+        Dim objHospSetupdto As Cylaza.Mediware.CAS.Core.HospitalSettingsDto
+        Dim OPBLL As New Cylaza.Mediware.CAS.Domain.OutPatientBLL
+        Dim AppBLL As New Cylaza.Mediware.CAS.Domain.AppointmentBLL
         Dim dt As New DataTable
         Dim FileMax As String = ""
-        Dim refbll As Cylaza.Sysatro.CAS.Domain.ReferenceBLL
+        Dim refbll As Cylaza.Mediware.CAS.Domain.ReferenceBLL
         Dim Strhtml As New StringBuilder
-        Dim objSetngbll As Cylaza.Sysatro.CAS.Domain.SettingsBLL
+        Dim objSetngbll As Cylaza.Mediware.CAS.Domain.SettingsBLL
         Dim Fdate, Tdate As DateTime
         Dim val = 0
         Dim ReSubmitStatus = ""
         Dim i As Integer = 0
         Dim resubstatus As Integer
-        objSetngbll = New Cylaza.Sysatro.CAS.Domain.SettingsBLL
-        objHospSetupdto = New Cylaza.Sysatro.CAS.Core.HospitalSettingsDto
-        refbll = New Cylaza.Sysatro.CAS.Domain.ReferenceBLL
-        objInv = New Cylaza.Sysatro.CAS.Domain.InvestigationBLL
-        Dim objDocBll = New Cylaza.Sysatro.CAS.Domain.DoctorBLL
+        objSetngbll = New Cylaza.Mediware.CAS.Domain.SettingsBLL
+        objHospSetupdto = New Cylaza.Mediware.CAS.Core.HospitalSettingsDto
+        refbll = New Cylaza.Mediware.CAS.Domain.ReferenceBLL
+        objInv = New Cylaza.Mediware.CAS.Domain.InvestigationBLL
+        Dim objDocBll = New Cylaza.Mediware.CAS.Domain.DoctorBLL
 
         Try
             Dim objds, dt1 As New DataTable
@@ -311,7 +311,7 @@ Partial Public Class InsAjaxRequest
     End Sub
 
     Private Sub INS_SchemeList(ByVal sWord As String, Topup As String)
-        Dim objSettingBll As New Cylaza.Sysatro.CAS.Domain.SettingsBLL
+        Dim objSettingBll As New Cylaza.Mediware.CAS.Domain.SettingsBLL
         Dim dt As New DataTable
         Dim obj As New GenFunction
         Dim Strhtml As New StringBuilder
@@ -334,7 +334,7 @@ Partial Public Class InsAjaxRequest
 
     End Sub
     Private Sub INS_inOrganisationList(ByVal sWord As String, Topup As String)
-        Dim objSettingBll As New Cylaza.Sysatro.CAS.Domain.SettingsBLL
+        Dim objSettingBll As New Cylaza.Mediware.CAS.Domain.SettingsBLL
         Dim dt As New DataTable
         Dim obj As New GenFunction
         Dim Strhtml As New StringBuilder
@@ -356,18 +356,6 @@ Partial Public Class InsAjaxRequest
         End Try
 
     End Sub
-
-    Private Function HighlightMatch(text As String, word As String) As String
-        Dim result As New StringBuilder
-        Dim pos As Integer = 0
-        For Each m As Match In Regex.Matches(text, Regex.Escape(word), RegexOptions.IgnoreCase)
-            result.Append(HttpUtility.HtmlEncode(text.Substring(pos, m.Index - pos)))
-            result.Append("<span style='color:red'>" & HttpUtility.HtmlEncode(word) & "</span>")
-            pos = m.Index + m.Length
-        Next
-        result.Append(HttpUtility.HtmlEncode(text.Substring(pos)))
-        Return result.ToString()
-    End Function
 
     Private Function JsArgument(value As String) As String
         Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(value).Replace("%", "%25"))

@@ -1,5 +1,5 @@
-Imports Cylaza.Sysatro.CAS.Domain
-Imports Cylaza.Sysatro.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
+Imports Cylaza.Mediware.CAS.Core
 Imports System.Web.Services
 Imports System.Web.Script.Services
 Imports System.Web.UI.WebControls

@@ -1,7 +1,7 @@
 Imports System.Web.Script.Serialization
 Imports System.Text
-Imports Cylaza.Sysatro.CAS.Core
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
 
 
 Partial Public Class InsAjaxRequest
@@ -764,13 +764,5 @@ Partial Public Class InsAjaxRequest
             LogCommon.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
-
-    ''' <summary>
-    ''' Convert.ToString turns DBNull and Nothing into an empty string, so null columns passed here
-    ''' render as empty text instead of throwing.
-    ''' </summary>
-    Private Shared Function HtmlText(value As Object) As String
-        Return System.Web.HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
 
 End Class

@@ -512,11 +512,4 @@ Partial Public Class InsAjaxRequest
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Converts any cell value to text and HTML-encodes it. Nothing and DBNull both become an empty
-    ''' string.
-    ''' </summary>
-    Private Function HtmlText(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
 End Class

@@ -413,9 +413,4 @@ Partial Public Class InsAjaxRequest
         End Try
     End Sub
 
-    Private Shared Function HtmlText(ByVal value As Object) As String
-        ' Convert.ToString turns DBNull and Nothing into an empty string, so null columns encode
-        ' to empty text instead of throwing.
-        Return HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
 End Class

@@ -10,6 +10,27 @@ Imports System.Text
 Partial Public Class InsAjaxRequest
     Inherits System.Web.UI.Page
 
+    ''' <summary>
+    ''' The page's start: Type names the action Sub, and each of its arguments is read from the
+    ''' request under the Sub's own parameter name. An absent Optional argument keeps the Sub's
+    ''' default and an absent required one is "". A Type that names no action writes nothing.
+    ''' </summary>
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+        Dim action = GetType(InsAjaxRequest).GetMethod("" & Request("Type"), Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.DeclaredOnly)
+        If action Is Nothing OrElse Not action.IsPrivate OrElse action.ReturnType IsNot GetType(Void) Then Exit Sub
+        decimalformate = New InsuranceBLL().FormatDecimal()
+        Dim args = action.GetParameters().Select(Function(p) If(Request(p.Name), If(p.IsOptional, p.DefaultValue, ""))).ToArray()
+        action.Invoke(Me, args)
+    End Sub
+
+    ''' <summary>
+    ''' The page answers with a fragment, so the script goes into it and the browser runs it when
+    ''' it inserts the fragment.
+    ''' </summary>
+    Protected Sub RunScript(ByVal script As String, ByVal addScriptTags As Boolean)
+        Response.Write("<script type='text/javascript'>" & script & "</script>")
+    End Sub
+
 
     ''' <summary>
     ''' Writes an HTML table of the reimbursements from GetReimbursementStatus for the range fdte to

@@ -404,25 +404,4 @@ Partial Public Class InsAjaxRequest
         Return HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(Convert.ToString(value)).Replace("%", "\u0025"))
     End Function
 
-    ''' <summary>
-    ''' Text outside the matches is HTML-encoded piece by piece, and each match is replaced by the
-    ''' encoded search word, not by the original text. Matching ignores case, so "Dr Anand" with
-    ''' word "an" yields "Dr " + span("an") + span("an") + "d", and the capital A shows in lower
-    ''' case.
-    ''' </summary>
-    Private Shared Function HighlightWord(ByVal text As String, ByVal word As String) As String
-        Dim sb As New StringBuilder
-        Dim pos As Integer = 0
-        ' Only "." is escaped before the word is used as a pattern. An empty word matches at every
-        ' position, so empty spans are inserted between characters, but the full text is still
-        ' output.
-        For Each m As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(text, word.Replace(".", "\."), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-            sb.Append(HttpUtility.HtmlEncode(text.Substring(pos, m.Index - pos)))
-            sb.Append("<span style='color:red'>").Append(HttpUtility.HtmlEncode(word)).Append("</span>")
-            pos = m.Index + m.Length
-        Next
-        sb.Append(HttpUtility.HtmlEncode(text.Substring(pos)))
-        Return sb.ToString
-    End Function
-
 End Class

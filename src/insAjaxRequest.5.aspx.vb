@@ -1,6 +1,6 @@
 Imports System.Web
-Imports Cylaza.Sysatro.CAS.Domain
-Imports Cylaza.Sysatro.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
+Imports Cylaza.Mediware.CAS.Core
 
 Partial Public Class InsAjaxRequest
     Inherits System.Web.UI.Page
@@ -14,7 +14,7 @@ Partial Public Class InsAjaxRequest
     ''' </summary>
     Private Sub INS_PreRequest(ByVal FromDate As String, Optional ByVal ToDate As String = "", Optional ByVal Status As String = "All", Optional ByVal FilterBy As String = "ALL")
 
-        Dim oOPAppt As New Cylaza.Sysatro.CAS.Domain.AppointmentBLL()
+        Dim oOPAppt As New Cylaza.Mediware.CAS.Domain.AppointmentBLL()
         Dim dtReqList As New DataTable
         Dim oGen As New GenFunction
         Dim oStr As New System.Text.StringBuilder

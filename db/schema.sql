@@ -1,0 +1,74 @@
+-- The insurance desk's tables (PostgreSQL). Each section serves one group of actions.
+
+-- The hospital's one settings row.
+CREATE TABLE hospital (
+    hoc_web_imagepath text NOT NULL,
+    hoc_decimalformat text NOT NULL,
+    inc_periodrange   integer NOT NULL
+);
+INSERT INTO hospital VALUES ('http://localhost/images', '0.00', 30);
+
+CREATE TABLE menu (
+    cuniq_id    text PRIMARY KEY,
+    nsubmenu_id integer,
+    cmodule     text,
+    nmain_menu  integer,
+    cmenu_url   text
+);
+INSERT INTO menu VALUES ('PATIENT_SEARCH', 12, 'OP', 3, 'Patient/PatientSearch.aspx?Mode=V');
+
+-- Patients: pt_no is ten zero-padded digits.
+CREATE TABLE patient (
+    pt_no        text PRIMARY KEY,
+    sal_desc     text,
+    ptc_ptname   text NOT NULL,
+    ptc_sex      char(1) NOT NULL,
+    ptd_dob      date,
+    ptype        text,
+    patientphoto text
+);
+
+-- Payers: tpa_type 'T' is a TPA, other letters are other payers.
+CREATE TABLE tpa (
+    tpa_code text PRIMARY KEY,
+    tpa_name text NOT NULL,
+    tpa_type char(1) NOT NULL,
+    payer    text
+);
+
+CREATE TABLE insurance_company (
+    inc_code text PRIMARY KEY,
+    inc_desc text NOT NULL,
+    tpa_code text REFERENCES tpa
+);
+
+CREATE TABLE policy (
+    po_code  text PRIMARY KEY,
+    poc_name text NOT NULL,
+    inc_code text REFERENCES insurance_company,
+    tpa_code text REFERENCES tpa
+);
+
+CREATE TABLE speciality (
+    sp_code text PRIMARY KEY,
+    sp_desc text NOT NULL
+);
+
+CREATE TABLE doctor (
+    do_code  text PRIMARY KEY,
+    doc_name text NOT NULL,
+    sp_code  text REFERENCES speciality,
+    ho_code  text
+);
+
+-- Reimbursements
+
+-- Procedure requests
+
+-- Surgery requests
+
+-- Pre-approval requests
+
+-- E-claims
+
+-- Look-up lists
