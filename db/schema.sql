@@ -61,6 +61,15 @@ CREATE TABLE doctor (
     ho_code  text
 );
 
+-- Files attached to a request: idc_doctype '' for a procedure request, 'Preapproval' for a
+-- pre-approval request.
+CREATE TABLE ins_document (
+    idc_slno     serial PRIMARY KEY,
+    idc_reqslno  text NOT NULL,
+    idc_doctype  text NOT NULL,
+    idc_filepath text NOT NULL
+);
+
 -- Reimbursements
 
 -- Procedure requests

@@ -11,9 +11,6 @@ Namespace Cylaza.Mediware.CAS.Domain
         Public Function GetProcedureDetails_pro(ByVal requestSlNo As String, ByVal status As String, ByVal p3 As String) As DataTable
             Throw New NotImplementedException()
         End Function
-        Public Function GetApproveFile_detl(ByVal requestSlNo As Object, ByVal fromDate As Date, ByVal toDate As Date, ByVal docType As String) As DataTable
-            Throw New NotImplementedException()
-        End Function
     End Class
 
 End Namespace

@@ -27,6 +27,14 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataAccess.GetTable("SELECT hoc_web_imagepath FROM hospital")
         End Function
 
+        ''' <summary>
+        ''' The files attached to one request: docType "" for a procedure request, "Preapproval"
+        ''' for a pre-approval request.
+        ''' </summary>
+        Public Function GetApproveFile_detl(ByVal requestSlNo As String, ByVal fromDate As Date, ByVal toDate As Date, ByVal docType As String) As DataTable
+            Return DataAccess.GetTable("SELECT idc_filepath FROM ins_document WHERE idc_reqslno = @p0 AND idc_doctype = @p1 ORDER BY idc_slno", requestSlNo, docType)
+        End Function
+
     End Class
 
 End Namespace
