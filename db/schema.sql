@@ -79,5 +79,43 @@ CREATE TABLE ins_document (
 -- Pre-approval requests
 
 -- E-claims
+-- Claim files uploaded to the payers' portal: ecf_status 1 for a re-submitted file, other values
+-- for the rest. A file belongs to the day it was last uploaded (its re-submission date, else its
+-- submission date).
+CREATE TABLE ec_file (
+    ecf_slno      serial PRIMARY KEY,
+    ecf_filename  text,
+    ecf_remno     text,
+    ecf_status    integer NOT NULL,
+    ecf_subdate   date NOT NULL,
+    ecf_resubdate date,
+    ecf_netamt    numeric(12,2) NOT NULL,
+    ecf_paidamt   numeric(12,2) NOT NULL,
+    ecf_rejamt    numeric(12,2) NOT NULL,
+    ecf_reccount  integer
+);
+
+-- Bills held back: ehb_stage 'S' from submission, 'R' from re-submission.
+CREATE TABLE ec_held_bill (
+    ehb_invno    text PRIMARY KEY,
+    ehb_stage    char(1) NOT NULL,
+    pt_no        text REFERENCES patient,
+    ehb_invdate  date NOT NULL,
+    ehb_amt      numeric(12,2) NOT NULL,
+    inc_code     text NOT NULL REFERENCES insurance_company,
+    tpa_code     text REFERENCES tpa,
+    ehb_subgroup text
+);
+
+-- Claim submissions, each to one payer (tpa) for one insurance company.
+CREATE TABLE ec_submission (
+    ecs_subno     text PRIMARY KEY,
+    tpa_code      text NOT NULL REFERENCES tpa,
+    inc_code      text NOT NULL REFERENCES insurance_company,
+    ecs_dhpono    text,
+    ecs_billcount integer,
+    ecs_subamt    numeric(12,2) NOT NULL,
+    ecs_sdate     date NOT NULL
+);
 
 -- Look-up lists

@@ -38,5 +38,31 @@ INSERT INTO doctor VALUES
 -- Pre-approval requests
 
 -- E-claims
+INSERT INTO patient VALUES
+    ('0000000601', 'Mr.', 'Faisal Rahman', 'M', '1979-06-14', 'GE', NULL),
+    ('0000000602', 'Mrs.', 'Gita Menon', 'F', '1985-09-02', 'GE', NULL);
+
+-- Files: the range 01/03/2024-31/03/2024 holds 1, 2 and 3 (3 by its re-submission date); 4 is a
+-- day before it, 5 is re-submitted a day after it though first submitted inside it.
+INSERT INTO ec_file (ecf_filename, ecf_remno, ecf_status, ecf_subdate, ecf_resubdate, ecf_netamt, ecf_paidamt, ecf_rejamt, ecf_reccount) VALUES
+    ('claims_0301.xml', 'R-101', 0, '2024-03-01', NULL, 5000, 4000, 1000, 12),
+    ('claims_0331.xml', NULL, 2, '2024-03-31', NULL, 2500, 0, 0, 5),
+    ('resub_0315.xml', 'R-103', 1, '2024-02-10', '2024-03-15', 1200, 0, 1200, 3),
+    ('claims_0229.xml', 'R-104', 0, '2024-02-29', NULL, 700, 700, 0, 2),
+    ('resub_0401.xml', 'R-105', 1, '2024-03-05', '2024-04-01', 900, 0, 900, 1);
+
+INSERT INTO ec_held_bill VALUES
+    ('INV601', 'S', '0000000601', '2024-03-01', 1500, 'I01', 'T01', 'GOLD'),
+    ('INV602', 'S', '0000000602', '2024-03-31', 820.50, 'I02', 'T01', 'SILVER'),
+    ('INV603', 'S', '0000000601', '2024-03-15', 300, 'I03', 'T02', 'BASIC'),
+    ('INV604', 'S', '0000000602', '2024-02-29', 100, 'I01', 'T01', 'GOLD'),
+    ('INV605', 'S', '0000000601', '2024-04-01', 200, 'I01', 'T01', 'GOLD'),
+    ('INV611', 'R', '0000000601', '2024-03-10', 2000, 'I03', 'T02', 'GOLD'),
+    ('INV612', 'R', '0000000602', '2024-03-20', 450, 'I01', NULL, 'VIP');
+
+INSERT INTO ec_submission VALUES
+    ('SUB601', 'T01', 'I01', 'DHPO-1', 4, 5200, '2024-03-01'),
+    ('SUB602', 'C01', 'I03', 'DHPO-2', 2, 1300, '2024-03-31'),
+    ('SUB603', 'T02', 'I03', 'DHPO-3', 1, 400, '2024-04-01');
 
 -- Look-up lists
