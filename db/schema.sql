@@ -81,3 +81,34 @@ CREATE TABLE ins_document (
 -- E-claims
 
 -- Look-up lists
+CREATE TABLE relation (
+    re_code  text PRIMARY KEY,
+    rec_desc text NOT NULL
+);
+
+-- Reasons for rejecting a bill in settlement.
+CREATE TABLE rejection_category (
+    rjc_code text PRIMARY KEY,
+    rjc_desc text NOT NULL
+);
+
+CREATE TABLE discount_authority (
+    da_code  text PRIMARY KEY,
+    dac_desc text NOT NULL
+);
+
+CREATE TABLE discount_category (
+    dc_code  text PRIMARY KEY,
+    dcc_desc text NOT NULL
+);
+
+CREATE TABLE scheme (
+    schemecode text PRIMARY KEY,
+    schemename text NOT NULL
+);
+
+-- Insurance organisations.
+CREATE TABLE organisation (
+    organisationcode text PRIMARY KEY,
+    organisation     text NOT NULL
+);

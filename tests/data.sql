@@ -40,3 +40,33 @@ INSERT INTO doctor VALUES
 -- E-claims
 
 -- Look-up lists
+INSERT INTO patient VALUES
+    ('0000000701', 'Mr.', 'Dev Raj', 'M', NULL, 'GE', NULL),
+    ('0000000702', 'Ms.', 'Esha Pillai', 'F', '1990-03-05', 'GE', NULL);
+
+INSERT INTO tpa VALUES
+    ('T71', 'O''NEIL CARE', 'T', 'ONeil Payer'),
+    ('T72', '100% CARE', 'T', 'Full Payer'),
+    ('T73', '1000 CARE', 'T', 'Thousand Payer'),
+    ('T74', 'R&R <CARE>', 'T', 'RR Payer');
+
+INSERT INTO insurance_company VALUES
+    ('I71', 'ST JOHN''S MUTUAL', 'T01');
+
+INSERT INTO relation VALUES
+    ('R1', 'Father'), ('R2', 'Mother'), ('R3', 'Spouse');
+
+INSERT INTO rejection_category VALUES
+    ('NOAUTH', 'No authorisation'), ('NODOC', 'Documents missing'), ('EXCL', 'Policy exclusion');
+
+INSERT INTO discount_authority VALUES
+    ('DA1', 'Medical Director'), ('DA2', 'Finance Manager');
+
+INSERT INTO discount_category VALUES
+    ('DC1', 'Staff'), ('DC2', 'Senior Citizen');
+
+INSERT INTO scheme VALUES
+    ('SC1', 'Chief Minister Scheme'), ('SC2', 'A_B Cover'), ('SC3', 'AXB Cover');
+
+INSERT INTO organisation VALUES
+    ('OR1', 'Government of Kerala'), ('OR2', 'Indian Railways');

@@ -11,12 +11,19 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return New HospitalSettingsDto With {.WebImagePath = Convert.ToString(New InsuranceBLL().Getweblink().Rows(0)(0))}
         End Function
 
+        ''' <summary>
+        ''' SCHEMECODE, SCHEMENAME of the schemes whose name holds the word, whatever its case.
+        ''' </summary>
         Public Function GetScheme(ByVal word As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetTable("SELECT schemecode, schemename FROM scheme WHERE strpos(upper(schemename), upper(@p0)) > 0 ORDER BY schemename", word)
         End Function
 
+        ''' <summary>
+        ''' ORGANISATIONCODE, ORGANISATION of the insurance organisations whose name holds the word,
+        ''' whatever its case.
+        ''' </summary>
         Public Function GetInsuranceOrganisation(ByVal word As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetTable("SELECT organisationcode, organisation FROM organisation WHERE strpos(upper(organisation), upper(@p0)) > 0 ORDER BY organisation", word)
         End Function
 
     End Class
