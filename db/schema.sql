@@ -72,6 +72,28 @@ CREATE TABLE ins_document (
 
 -- Reimbursements
 
+-- One reimbursement request for one bill. reimb_status: R requested, C processed (checked),
+-- A acknowledged, Y not listed. billno is stored zero-padded to six characters. The dates of
+-- the later steps stay null until the step is taken.
+CREATE TABLE reimbursement (
+    ric_slno       integer PRIMARY KEY,
+    ri_no          text NOT NULL,
+    rid_date       date NOT NULL,
+    pt_no          text NOT NULL REFERENCES patient,
+    billslno       integer NOT NULL,
+    billno         text NOT NULL,
+    billdate       date NOT NULL,
+    bltype         text NOT NULL,
+    do_code        text REFERENCES doctor,
+    credit         numeric(12,2) NOT NULL,
+    reimb_status   char(1) NOT NULL,
+    rid_recvddate  date NOT NULL,
+    rid_checkdate  date,
+    rid_ackdate    date,
+    rid_returndate date,
+    rid_duedate    date
+);
+
 -- Procedure requests
 
 -- Surgery requests
