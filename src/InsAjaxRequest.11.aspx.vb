@@ -470,6 +470,14 @@ Partial Class InsAjaxRequest
     End Sub
 
     ''' <summary>
+    ''' Concatenating with an empty string turns the value into text before encoding, and Nothing
+    ''' becomes an empty string.
+    ''' </summary>
+    Private Shared Function HtmlText(value As Object) As String
+        Return HttpUtility.HtmlEncode("" & value)
+    End Function
+
+    ''' <summary>
     ''' Escapes a value for a single-quoted literal in a DataTable filter expression by doubling
     ''' each quote.
     ''' </summary>

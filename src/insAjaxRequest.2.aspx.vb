@@ -966,15 +966,6 @@ Partial Class InsAjaxRequest
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Convert.ToString turns Nothing and DBNull.Value into "", so a null passed here without a
-    ''' check renders as empty text. HtmlEncode in .NET 4 also encodes the apostrophe, and every
-    ''' attribute built in this page is single-quoted.
-    ''' </summary>
-    Private Shared Function HtmlText(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
-
 #End Region
 
 End Class
