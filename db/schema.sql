@@ -77,6 +77,39 @@ CREATE TABLE ins_document (
 -- Surgery requests
 
 -- Pre-approval requests
+-- pre_status: N Pending, S Sent, A Approved, R Rejected, Q Ext. Query Asked, D Ext. Query Replied,
+-- I Int. Query Asked, E Int. Query Replied, W Ext. Query Submitted. pre_queryaskto: I Insurance,
+-- D Doctor, N Nurse.
+CREATE TABLE preapproval_request (
+    pre_slno       integer PRIMARY KEY,
+    pt_no          text NOT NULL REFERENCES patient,
+    tpa_code       text REFERENCES tpa,
+    inc_code       text REFERENCES insurance_company,
+    po_code        text REFERENCES policy,
+    pre_policyno   text NOT NULL,
+    do_code        text REFERENCES doctor,
+    pre_bedno      text,
+    pre_days       integer,
+    pre_reqdate    date NOT NULL,
+    pre_reqamt     numeric(12,2) NOT NULL,
+    pre_status     char(1) NOT NULL,
+    pre_queryaskto char(1),
+    pre_apprdate   date,
+    pre_apprcode   text,
+    pre_appramt    numeric(12,2),
+    pre_remarks    text
+);
+
+-- The extension of a request, at most one.
+CREATE TABLE preapproval_extension (
+    pre_slno     integer PRIMARY KEY REFERENCES preapproval_request,
+    pex_days     integer,
+    pex_reqdate  date NOT NULL,
+    pex_reqamt   numeric(12,2) NOT NULL,
+    pex_apprdate date,
+    pex_apprcode text,
+    pex_appramt  numeric(12,2)
+);
 
 -- E-claims
 
