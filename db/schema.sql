@@ -75,6 +75,24 @@ CREATE TABLE ins_document (
 -- Procedure requests
 
 -- Surgery requests
+-- One surgery insurance request: ins_status P pending, S sent, A approved, R rejected, Q/D
+-- external query asked/replied, I/E internal query asked/replied, W external query submitted.
+CREATE TABLE surgery_request (
+    tb_slno        text PRIMARY KEY,
+    pt_no          text NOT NULL REFERENCES patient,
+    src_desc       text,
+    tpa_code       text REFERENCES tpa,
+    inc_code       text REFERENCES insurance_company,
+    do_code        text REFERENCES doctor,
+    nsc_desc       text,
+    tbd_date       date NOT NULL,
+    bkd_date       date,
+    ins_status     char(1) NOT NULL,
+    reqtype        char(1),
+    iqc_queryaskto char(1),
+    sfilepath      text,
+    apprfilepath   text
+);
 
 -- Pre-approval requests
 

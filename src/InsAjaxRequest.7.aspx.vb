@@ -45,6 +45,7 @@ Partial Public Class InsAjaxRequest
         Dim dr As DataRow
         Dim dr2 As DataRow
         Try
+            objHosSetting = objSetting.GetHospitalSettings()
             dtPenSrgRequeset = New Data.DataTable
             ' A missing or unparsable start date falls back to today. The day-first format means
             ' "05/03" reads as 5 March.
@@ -162,7 +163,7 @@ Partial Public Class InsAjaxRequest
                         If SurgeryDesc.Length > 20 Then
                             sb.AppendLine("<td title='" & HtmlText(StrConv(dr("SRC_DESC"), VbStrConv.ProperCase)) & "'>" & HtmlText(SurgeryDesc.Substring(0, 20)) & "...</td>")
                         Else
-                            sb.AppendLine("<td style='width:5px'></td>")
+                            sb.AppendLine("<td title='" & HtmlText(SurgeryDesc) & "'>" & HtmlText(SurgeryDesc) & "</td>")
                         End If
                     Else
                         sb.AppendLine("<td style='width:5px'></td>")
@@ -174,7 +175,7 @@ Partial Public Class InsAjaxRequest
                         If Sal2.Length > 5 Then
                             sb.AppendLine("<td title='" & HtmlText(StrConv(dr("TPA_NAME"), VbStrConv.ProperCase)) & "'>" & HtmlText(Sal2.Substring(0, 5)) & "...</td>")
                         Else
-                            sb.AppendLine("<td style='width:5px'></td>")
+                            sb.AppendLine("<td title='" & HtmlText(Sal2) & "'>" & HtmlText(Sal2) & "</td>")
                         End If
                     Else
                         sb.AppendLine("<td style='width:5px'></td>")
@@ -187,7 +188,7 @@ Partial Public Class InsAjaxRequest
                         If symp.Length > 8 Then
                             sb.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(StrConv(dr("INC_DESC"), VbStrConv.ProperCase)) & "'>" & HtmlText(symp.Substring(0, 8)) & "...</td>")
                         Else
-                            sb.AppendLine("<td style='width:5px'></td>")
+                            sb.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(symp) & "'>" & HtmlText(symp) & "</td>")
                         End If
                     Else
                         sb.AppendLine("<td style='width:5px'></td>")
