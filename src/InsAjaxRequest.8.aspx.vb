@@ -36,7 +36,7 @@ Partial Public Class InsAjaxRequest
         Dim AttribStr As String = ""
         i = 0
         objSetBll = New SettingsBLL
-        objHspDto = New HospitalSettingsDto
+        objHspDto = objSetBll.GetHospitalSettings()
         objRefBLL = New ReferenceBLL
         objInvestigationBLL = New InvestigationBLL
         objdocBLL = New DoctorBLL
@@ -308,7 +308,7 @@ Partial Public Class InsAjaxRequest
                         If TPASTR.Length > 7 Then
                             StrBuil.AppendLine("<td title='" & HttpUtility.HtmlEncode(StrConv(drItem("TpaName"), VbStrConv.ProperCase)) & "'>" & HttpUtility.HtmlEncode(TPASTR.Substring(0, 7)) & "...</td>")
                         Else
-                            StrBuil.AppendLine("<td style='width:5px'></td>")
+                            StrBuil.AppendLine("<td title='" & HttpUtility.HtmlEncode(TPASTR) & "'>" & HttpUtility.HtmlEncode(TPASTR) & "</td>")
                         End If
                     Else
                         StrBuil.AppendLine("<td style='width:5px'></td>")
@@ -322,7 +322,7 @@ Partial Public Class InsAjaxRequest
                         If INSSTR.Length > 12 Then
                             StrBuil.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HttpUtility.HtmlEncode(StrConv(drItem("InsDesc"), VbStrConv.ProperCase)) & "'>" & HttpUtility.HtmlEncode(INSSTR) & "</td>")
                         Else
-                            StrBuil.AppendLine("<td style='width:5px'></td>")
+                            StrBuil.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HttpUtility.HtmlEncode(INSSTR) & "'>" & HttpUtility.HtmlEncode(INSSTR) & "</td>")
                         End If
                         StrBuil.AppendLine("<td style='width:5px'></td>")
                     Else
