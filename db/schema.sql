@@ -73,6 +73,41 @@ CREATE TABLE ins_document (
 -- Reimbursements
 
 -- Procedure requests
+-- One procedure (pre-authorisation) request. inc_close: N pending, S sent, Y completed,
+-- R rejected, Q/D external query asked/replied, I/E internal query asked/replied, W external
+-- query submitted. Its approved files are the ins_document rows with idc_doctype ''.
+CREATE TABLE procedure_request (
+    inc_slno       text PRIMARY KEY,
+    pt_no          text NOT NULL REFERENCES patient,
+    ins_policyno   text,
+    tpa_code       text REFERENCES tpa,
+    inc_code       text REFERENCES insurance_company,
+    do_code        text REFERENCES doctor,
+    ipop           text,
+    ins_date       date NOT NULL,
+    ins_senddate   date,
+    ins_priority   char(1),
+    inc_close      char(1) NOT NULL,
+    iqc_queryaskto char(1),
+    inn_resubcount integer,
+    sfilepath      text
+);
+
+-- The procedures of a request. ins_mark: Y approved, N pending, R rejected, X not required.
+CREATE TABLE procedure_line (
+    prl_slno        serial PRIMARY KEY,
+    inc_slno        text NOT NULL REFERENCES procedure_request,
+    pdc_desc        text NOT NULL,
+    prn_qty         integer NOT NULL,
+    scn_oprate      numeric(12,2) NOT NULL,
+    scn_discountper numeric(12,2) NOT NULL,
+    scn_netamount   numeric(12,2) NOT NULL,
+    ins_mark        char(1) NOT NULL,
+    ins_appdate     date,
+    approvalcode    text,
+    ins_expdate     date,
+    procremarks     text
+);
 
 -- Surgery requests
 

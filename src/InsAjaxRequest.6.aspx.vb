@@ -138,7 +138,7 @@ Partial Public Class InsAjaxRequest
                             Strfilling.AppendLine("      <td style='width:10%;'>" & HtmlText(IIf(IsDBNull(dt.Rows(i)("PTC_PTNAME")), "", StrConv(dt.Rows(i)("PTC_PTNAME").ToString, VbStrConv.ProperCase))) & "</td>")
                             Strfilling.AppendLine("      <td style='width:5%;'>" & HtmlText(IIf(IsDBNull(dt.Rows(i)("TPA_NAME")), "", StrConv(dt.Rows(i)("TPA_NAME").ToString, VbStrConv.ProperCase))) & "</td>")
                             Strfilling.AppendLine("      <td style='width:10%;'>" & HtmlText(IIf(IsDBNull(dt.Rows(i)("INC_DESC")), "", StrConv(dt.Rows(i)("INC_DESC").ToString, VbStrConv.ProperCase))) & "</td>")
-                            Strfilling.AppendLine("      <td style='width:10%;'> " & HtmlText(IIf(IsDBNull(dt.Rows(i)("INC_DESC")), "", StrConv(dt.Rows(i)("INC_DESC").ToString, VbStrConv.ProperCase))) & "</td>")
+                            Strfilling.AppendLine("      <td style='width:10%;'> " & HtmlText(IIf(IsDBNull(dt.Rows(i)("INS_DATE")), "", StrConv(dt.Rows(i)("INS_DATE").ToString, VbStrConv.ProperCase))) & "</td>")
                             For j As Integer = 0 To dtProc.Rows.Count - 1
                                 ' The first procedure line shares the request's row. Each later
                                 ' line closes that row and opens a new one with seven blank cells,

@@ -393,6 +393,7 @@ Partial Public Class InsAjaxRequest
             StrBuild.AppendLine("       </tbody>")
             StrBuild.AppendLine("   </table>")
             StrBuild.AppendLine("</div>")
+            Response.Write(StrBuild.ToString)
             ' Surgery requests take the parsed StartDate and EndDate directly.
             _SurgeryRequestDt = _InsuranceBLL.GetSurgeryRequests("ALL", "", "", "", "", StartDate, EndDate, "", "")
 
