@@ -43,7 +43,7 @@ Partial Public Class InsAjaxRequest
         incrNumber = 0
 
         Dim ObjSett As New SettingsBLL
-        Dim obj As New HospitalSettingsDto
+        Dim obj As HospitalSettingsDto = ObjSett.GetHospitalSettings()
         Dim objRef As New ReferenceBLL
         Dim objinvt As New InvestigationBLL
         Dim ObjDoc As New DoctorBLL

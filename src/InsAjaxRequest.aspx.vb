@@ -393,11 +393,11 @@ Partial Public Class InsAjaxRequest
             StrBuild.AppendLine("       </tbody>")
             StrBuild.AppendLine("   </table>")
             StrBuild.AppendLine("</div>")
-            Response.Write(StrBuild.ToString)
             ' Surgery requests take the parsed StartDate and EndDate directly.
             _SurgeryRequestDt = _InsuranceBLL.GetSurgeryRequests("ALL", "", "", "", "", StartDate, EndDate, "", "")
 
             _PreApprovalRequestDt = _InsuranceBLL.GetPreapprovalRequestList(CDate(Fdate), CDate(Tdate), "ALL", "", "", "")
+            Response.Write(StrBuild.ToString)
 
 
         Catch ex As Exception
