@@ -27,7 +27,7 @@ Partial Public Class InsAjaxRequest
     ''' The page answers with a fragment, so the script goes into it and the browser runs it when
     ''' it inserts the fragment.
     ''' </summary>
-    Protected Sub RunScript(ByVal script As String, ByVal addScriptTags As Boolean)
+    Protected Sub RunScript(ByVal script As String, ByVal p2 As Boolean)
         Response.Write("<script type='text/javascript'>" & script & "</script>")
     End Sub
 

@@ -4,7 +4,7 @@ Public Class StartTests
     Public Sub ATypeThatNamesNoActionWritesNothing()
         Assert.Equal("", Ask("NoSuchAction"))
         Assert.Equal("", Ask("HtmlText", "value=x"))
-        Assert.Equal("", Ask("RunScript", "script=alert(1)", "addScriptTags=True"))
+        Assert.Equal("", Ask("RunScript", "script=alert(1)", "p2=True"))
         Assert.Equal("", Ask("Page_Load"))
     End Sub
 
