@@ -50,12 +50,12 @@ Partial Class InsAjaxRequest
             ' Otherwise the start date stays today.
             If (dtInsurance.Rows.Count > 0 Or dtInsurance.Rows.Count <> 0) AndAlso IsDBNull(dtInsurance.Rows(0).Item("INC_PERIODRANGE")) = False Then
                 rangedate = IIf(IsDBNull(dtInsurance.Rows(0).Item("INC_PERIODRANGE")), "", dtInsurance.Rows(0).Item("INC_PERIODRANGE"))
-                ' The range is taken from today's day of month and the text is rebuilt as
-                ' day/month/year for CDate, e.g. the 20th with a range of 7 gives 13/month/year.
+                ' The start goes back the range in days from today on any day of the month, e.g.
+                ' the 20th with a range of 7 gives the 13th.
                 Date_Str = FromDatetime.Day - rangedate
                 Month_Str = FromDatetime.Month
                 year_str = FromDatetime.Year
-                FromDatetime = CDate(Date_Str & "/" & Month_Str & "/" & year_str)
+                FromDatetime = FromDatetime.AddDays(-CDbl(rangedate))
             End If
         Else
             ' A FromDate that does not parse as dd/MM/yyyy falls back to today.

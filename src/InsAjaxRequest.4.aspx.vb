@@ -59,14 +59,9 @@ Partial Public Class InsAjaxRequest
                 ' HTML.
                 If (PeriodTable.Rows.Count > 0 Or Not PeriodTable.Rows.Count = 0) AndAlso Not IsDBNull(PeriodTable.Rows(0)("INC_PERIODRANGE")) Then
                     PeriodRange = CStr(IIf(IsDBNull(PeriodTable.Rows(0)("INC_PERIODRANGE")), "", PeriodTable.Rows(0)("INC_PERIODRANGE")))
-                    ' DayDiff is today's day of the month minus the range. For example, on the 5th
-                    ' with a range of 10, DayDiff is -5, so the branch below sets the start to ten
-                    ' days before today. On the 20th with the same range, DayDiff is 10, so FromDt
-                    ' keeps the value set on the next line: today plus ten days.
+                    ' The start goes back the range from today on any day of the month.
                     DayDiff = CStr(FromDt.Day - CDbl(PeriodRange))
-                    ' AddDays moves the start forward by the range. This value is kept only when
-                    ' DayDiff is zero or more.
-                    FromDt = FromDt.AddDays(CDbl(PeriodRange))
+                    FromDt = FromDt.AddDays(-CDbl(PeriodRange))
                     If CDbl(DayDiff) < 0 Then
                         PrevDate = DateAdd(DateInterval.Day, -CDbl(PeriodRange), Now)
                         ' Now carries the time of day. The date is therefore written as dd/MM/yyyy

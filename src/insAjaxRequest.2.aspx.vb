@@ -61,10 +61,7 @@ Partial Class InsAjaxRequest
             Dim mnthfromdate As Date
             indb = ""
 
-            ' With no from-date, the start is derived from INC_PERIODRANGE, in days. Perdays is
-            ' today's day of the month minus that range. On the 25th with a range of 30, Perdays
-            ' is -5, so the start becomes 30 days before now. On the 25th with a range of 10,
-            ' Perdays is 15, so the start stays at today plus 10 days.
+            ' With no from-date, the start goes back INC_PERIODRANGE days from today.
             If fromDate = "" Then
                 mnthfromdate = Date.Today
                 Dim dsmnth As DataTable = insbll.GetInsurancePeriodRange()
@@ -74,7 +71,7 @@ Partial Class InsAjaxRequest
                     Dim percentdays As Double
                     percentdays = CDbl(IIf(IsDBNull(dsmnth.Rows(0).Item("INC_PERIODRANGE")), "", dsmnth.Rows(0).Item("INC_PERIODRANGE")))
                     Perdays = mnthfromdate.Day - percentdays
-                    mnthfromdate = mnthfromdate.AddDays(percentdays)
+                    mnthfromdate = mnthfromdate.AddDays(-percentdays)
 
                     If Perdays < 0 Then
                         Dim newback As DateTime = DateAdd(DateInterval.Day, -percentdays, Date.Now)

@@ -102,6 +102,18 @@ Public Class ProcedureTests
     End Sub
 
     <Fact>
+    Public Sub AnAgesDaysCountFromTheLastMonthAnniversary()
+        ' Born 25/12/1975, asked 18/03/2025: 49 years 2 months on 25/02/2025, then 21 days.
+        Dim body = Ask("INS_ApprovedProRequests", "fromDate=18/03/2025", "todate=18/03/2025")
+        Assert.Contains(">49</span>Y <span style='color:orangered;'>2</span>M <span style='color:orangered;'>21</span>D / Female<", RowOf(body, "PR312"))
+    End Sub
+
+    <Fact>
+    Public Sub PSRequestPROWithoutFromDateReachesBackByTheConfiguredPeriod()
+        Assert.Contains("data-Slno='PR313'", Ask("INS_PSRequestPRO"))
+    End Sub
+
+    <Fact>
     Public Sub DashBoardPSRequestPROFiltersByTpaAndInsurance()
         Dim all = {"PR301", "PR302", "PR303", "PR304", "PR305", "PR306", "PR307", "PR308", "PR309", "PR310"}
         Dim tpa = Ask("INS_DashBoardPSRequestPRO", "fromDate=01/03/2024", "todate=31/03/2024", "TPA=T02")

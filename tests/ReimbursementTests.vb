@@ -92,6 +92,14 @@ Public Class ReimbursementTests
         Assert.Equal("1 0 0 1", Counts(body))
     End Sub
 
+    <Fact>
+    Public Sub ReimbursmentWithoutFromDateReachesBackByTheConfiguredPeriod()
+        ' inc_periodrange is 30: received five days ago is listed, forty days ago is not.
+        Dim body = Ask("INS_Reimbursment")
+        Assert.Contains("RI-207", body)
+        Assert.DoesNotContain("RI-208", body)
+    End Sub
+
     ''' <summary>
     ''' The text between the first marker and the next one after it.
     ''' </summary>

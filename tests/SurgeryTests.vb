@@ -68,9 +68,7 @@ Public Class SurgeryTests
 
     <Fact>
     Public Sub AnEmptyFromDateReachesBackByTheConfiguredPeriod()
-        ' The page reaches back the 30 days of inc_periodrange only while the day of the month is
-        ' below 30; on the 30th and 31st it moves the start forward instead.
-        If Date.Today.Day >= 30 Then Return
+        ' The page reaches back the 30 days of inc_periodrange on any day of the month.
         Dim parts = Sections(Ask("INS_PSRequestSUR"))
         Assert.Equal({"SR410"}, Slnos(parts(0)))
     End Sub

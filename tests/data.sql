@@ -46,13 +46,17 @@ INSERT INTO reimbursement VALUES
     (4, 'RI-204', '2026-03-18', '0000000201', 504, '000126', '2026-03-17', 'PBL', 'D03', 320.00, 'Y', '2026-03-20', '2026-03-21', '2026-03-22', '2026-03-25', '2026-04-19'),
     (5, 'RI-205', '2026-03-30', '0000000204', 505, '000127', '2026-03-29', 'RPC', 'D01', 450.00, 'R', '2026-04-01', NULL, NULL, NULL, '2026-04-30'),
     -- Received today, for an unreadable date's fallback to today.
-    (6, 'RI-206', CURRENT_DATE, '0000000204', 506, '000128', CURRENT_DATE, 'OPC', 'D01', 100.00, 'R', CURRENT_DATE, NULL, NULL, NULL, NULL);
+    (6, 'RI-206', CURRENT_DATE, '0000000204', 506, '000128', CURRENT_DATE, 'OPC', 'D01', 100.00, 'R', CURRENT_DATE, NULL, NULL, NULL, NULL),
+    -- Received within the 30 days of inc_periodrange before today, and before them.
+    (7, 'RI-207', CURRENT_DATE - 6, '0000000202', 507, '000129', CURRENT_DATE - 6, 'OPC', 'D01', 200.00, 'R', CURRENT_DATE - 5, NULL, NULL, NULL, NULL),
+    (8, 'RI-208', CURRENT_DATE - 41, '0000000202', 508, '000130', CURRENT_DATE - 41, 'OPC', 'D01', 300.00, 'R', CURRENT_DATE - 40, NULL, NULL, NULL, NULL);
 
 -- Procedure requests
 INSERT INTO patient VALUES
     ('0000000301', 'Mr.', 'Ravi Shankar', 'M', '1984-03-05', 'VI', 'p301.jpg'),
     ('0000000302', 'Mrs.', 'Lata Menon', 'F', '1990-06-15', 'GE', NULL),
-    ('0000000303', 'Ms', 'Nisha Paul', 'F', '2000-01-01', NULL, NULL);
+    ('0000000303', 'Ms', 'Nisha Paul', 'F', '2000-01-01', NULL, NULL),
+    ('0000000304', 'Mrs.', 'Mary Jose', 'F', '1975-12-25', 'GE', NULL);
 
 INSERT INTO procedure_request VALUES
     ('PR301', '0000000301', 'P-301', 'T01', 'I01', 'D01', 'op', '2024-03-01', NULL, 'H', 'N', NULL, 0, NULL),
@@ -65,7 +69,9 @@ INSERT INTO procedure_request VALUES
     ('PR308', '0000000302', 'P-308', 'T02', 'I03', 'D02', 'ip', '2024-03-08', '2024-03-09', NULL, 'S', NULL, 0, NULL),
     ('PR309', '0000000301', 'P-309', 'T01', 'I01', 'D03', 'ip', '2024-03-31', '2024-03-10', 'H', 'Y', NULL, 0, NULL),
     ('PR310', '0000000303', 'P-310', 'T02', 'I03', 'D01', 'op', '2024-03-12', '2024-03-13', NULL, 'Q', 'I', 0, NULL),
-    ('PR311', '0000000301', 'P-311', 'T01', 'I01', 'D01', 'op', '2024-04-01', NULL, NULL, 'N', NULL, 0, NULL);
+    ('PR311', '0000000301', 'P-311', 'T01', 'I01', 'D01', 'op', '2024-04-01', NULL, NULL, 'N', NULL, 0, NULL),
+    ('PR312', '0000000304', 'P-312', 'T01', 'I01', 'D01', 'op', '2025-03-18', '2025-03-18', NULL, 'Y', NULL, 0, NULL),
+    ('PR313', '0000000302', 'P-313', 'T02', 'I03', 'D02', 'op', current_date - 10, NULL, NULL, 'N', NULL, 0, NULL);
 
 INSERT INTO procedure_line (inc_slno, pdc_desc, prn_qty, scn_oprate, scn_discountper, scn_netamount, ins_mark, ins_appdate, approvalcode, ins_expdate, procremarks) VALUES
     ('PR301', 'ECG', 1, 300, 0, 300, 'N', NULL, NULL, NULL, NULL),

@@ -51,7 +51,7 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "       CASE WHEN x.pre_slno IS NULL THEN '' ELSE 'E' END AS extendstatus," &
                 "       date_part('year', age(pt.ptd_dob))::integer AS yearage," &
                 "       date_part('month', age(pt.ptd_dob))::integer AS monthage," &
-                "       date_part('day', age(pt.ptd_dob))::integer AS dayage," &
+                "       (current_date - (pt.ptd_dob + date_trunc('month', age(pt.ptd_dob)))::date) AS dayage," &
                 "       t.tpa_name AS tpaname, i.inc_desc AS insdesc, COALESCE(p.poc_name, '') AS policyname," &
                 "       r.pre_policyno AS policyno, d.doc_name AS doctorname, r.pre_bedno AS bedno," &
                 "       r.pre_reqamt AS prereqamnt, r.pre_appramt AS appramnt, r.pre_queryaskto AS iqc_queryaskto" &

@@ -16,7 +16,7 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "SELECT r.inc_slno, r.inc_close, r.ins_policyno, r.pt_no AS patientno, p.ptc_ptname, " &
                 "p.ptc_ptname AS patientname, p.sal_desc AS saldesc, p.ptype, p.patientphoto, p.ptc_sex AS sex, " &
                 "extract(year FROM a.age)::integer AS yearage, extract(month FROM a.age)::integer AS monthage, " &
-                "extract(day FROM a.age)::integer AS dayage, r.ipop, t.tpa_name, i.inc_desc, d.doc_name, " &
+                "(r.ins_date - (p.ptd_dob + date_trunc('month', a.age))::date) AS dayage, r.ipop, t.tpa_name, i.inc_desc, d.doc_name, " &
                 "to_char(r.ins_date, 'DD/MM/YYYY') AS ins_date, to_char(r.ins_senddate, 'DD/MM/YYYY') AS ins_senddate, " &
                 "r.ins_priority, r.iqc_queryaskto, r.inn_resubcount, r.sfilepath, " &
                 "(SELECT min(idc_filepath) FROM ins_document WHERE idc_reqslno = r.inc_slno AND idc_doctype = '') AS apprfilepath, " &

@@ -15,7 +15,7 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "SELECT s.tb_slno, s.pt_no AS patientno, p.patientphoto, p.sal_desc AS saldesc, p.ptc_ptname AS patientname, p.ptype," &
                 " date_part('year', age(current_date, p.ptd_dob))::integer AS yearage," &
                 " date_part('month', age(current_date, p.ptd_dob))::integer AS monthage," &
-                " date_part('day', age(current_date, p.ptd_dob))::integer AS dayage," &
+                " (current_date - (p.ptd_dob + date_trunc('month', age(current_date, p.ptd_dob)))::date) AS dayage," &
                 " p.ptc_sex AS sex, s.src_desc, t.tpa_name, i.inc_desc, d.doc_name, s.nsc_desc," &
                 " to_char(s.tbd_date, 'DD/MM/YYYY') AS tbd_date, to_char(s.bkd_date, 'DD/MM/YYYY') AS bkd_date," &
                 " s.reqtype, s.ins_status, s.iqc_queryaskto, s.sfilepath, s.apprfilepath" &
