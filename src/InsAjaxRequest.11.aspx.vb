@@ -45,16 +45,13 @@ Partial Class InsAjaxRequest
         If FromDate = "" Then
             FromDatetime = Date.Today
             Dim dtInsurance As DataTable = ObjInsuranceBLL.GetInsurancePeriodRange()
-            Dim rangedate As String, Date_Str As String, Month_Str As String, year_str As String
+            Dim rangedate As String
             ' The period range is applied only when a row exists and INC_PERIODRANGE is not null.
             ' Otherwise the start date stays today.
             If (dtInsurance.Rows.Count > 0 Or dtInsurance.Rows.Count <> 0) AndAlso IsDBNull(dtInsurance.Rows(0).Item("INC_PERIODRANGE")) = False Then
                 rangedate = IIf(IsDBNull(dtInsurance.Rows(0).Item("INC_PERIODRANGE")), "", dtInsurance.Rows(0).Item("INC_PERIODRANGE"))
                 ' The start goes back the range in days from today on any day of the month, e.g.
                 ' the 20th with a range of 7 gives the 13th.
-                Date_Str = FromDatetime.Day - rangedate
-                Month_Str = FromDatetime.Month
-                year_str = FromDatetime.Year
                 FromDatetime = FromDatetime.AddDays(-CDbl(rangedate))
             End If
         Else
