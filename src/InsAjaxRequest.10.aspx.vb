@@ -74,10 +74,10 @@ Partial Public Class InsAjaxRequest
                     strHTML.AppendLine("<tr>")
                     strHTML.AppendLine("<td>" & i & "</td>")
 
-                    strHTML.AppendLine("<td>" & ESEclaimRow("COMPANY") & "</td>")
-                    strHTML.AppendLine("<td>" & ESEclaimRow("SUBGROUP") & "</td>")
-                    strHTML.AppendLine("<td>" & ESEclaimRow("PTNO") & "</td>")
-                    strHTML.AppendLine("<td>" & ESEclaimRow("INVNO") & "</td>")
+                    strHTML.AppendLine("<td>" & HttpUtility.HtmlEncode(ESEclaimRow("COMPANY")) & "</td>")
+                    strHTML.AppendLine("<td>" & HttpUtility.HtmlEncode(ESEclaimRow("SUBGROUP")) & "</td>")
+                    strHTML.AppendLine("<td>" & HttpUtility.HtmlEncode(ESEclaimRow("PTNO")) & "</td>")
+                    strHTML.AppendLine("<td>" & HttpUtility.HtmlEncode(ESEclaimRow("INVNO")) & "</td>")
 
                     Dim objdate As String
                     objdate = obj.GetDateString(ESEclaimRow("INVDATE"), "dd/MM/yyyy")
@@ -90,7 +90,7 @@ Partial Public Class InsAjaxRequest
             End If
             If i = 0 Then
                 strHTML.AppendLine("<tr style='cursor:default'>")
-                strHTML.AppendLine("<td colspan='5' style='text-align:left'>No Data Found !</td>")
+                strHTML.AppendLine("<td colspan='7' style='text-align:left'>No Data Found !</td>")
                 strHTML.AppendLine("</tr>")
             End If
             strHTML.AppendLine("        </tbody></table>")
@@ -161,11 +161,11 @@ Partial Public Class InsAjaxRequest
                     i = i + 1
                     strHTML.AppendLine("<tr>")
                     strHTML.AppendLine("<td align='center' style='width: 2%;'>" & i & "</td>")
-                    strHTML.AppendLine("<td>" & StrConv(ESEclaimRow("CUSTOMERNAME"), vbProperCase) & "</td>")
-                    strHTML.AppendLine("<td>" & StrConv(ESEclaimRow("COMPANY"), vbProperCase) & "</td>")
-                    strHTML.AppendLine("<td align='right' >" & ESEclaimRow("SUBNO") & "</td>")
+                    strHTML.AppendLine("<td>" & HttpUtility.HtmlEncode(StrConv(ESEclaimRow("CUSTOMERNAME"), vbProperCase)) & "</td>")
+                    strHTML.AppendLine("<td>" & HttpUtility.HtmlEncode(StrConv(ESEclaimRow("COMPANY"), vbProperCase)) & "</td>")
+                    strHTML.AppendLine("<td align='right' >" & HttpUtility.HtmlEncode(ESEclaimRow("SUBNO")) & "</td>")
                     strHTML.AppendLine("<td></td>")
-                    strHTML.AppendLine("<td align='right' >" & ESEclaimRow("dhpono") & "</td>")
+                    strHTML.AppendLine("<td align='right' >" & HttpUtility.HtmlEncode(ESEclaimRow("dhpono")) & "</td>")
                     strHTML.AppendLine("<td></td>")
 
                     strHTML.AppendLine("<td align='right'>" & ESEclaimRow("BILLCOUNT") & "</td>")
@@ -191,7 +191,7 @@ Partial Public Class InsAjaxRequest
             End If
             If i = 0 Then
                 strHTML.AppendLine("<tr style='cursor:default'>")
-                strHTML.AppendLine("<td colspan='8' style='text-align:left'>No Data Found !</td>")
+                strHTML.AppendLine("<td colspan='11' style='text-align:left'>No Data Found !</td>")
                 strHTML.AppendLine("</tr>")
             End If
             strHTML.AppendLine("        </tbody></table>")
@@ -269,14 +269,15 @@ Partial Public Class InsAjaxRequest
                 Dim ESEclaimRow As DataRow
                 For Each ESEclaimRow In dt.Select()
                     i = i + 1
+                    Strhtml.AppendLine("<tr>")
                     Strhtml.AppendLine("<td align='center' style='width: 2%;'>" & i & "</td>")
                     Dim submitDate As String
                     submitDate = obj.GetDateString(ESEclaimRow("RESUBDATE"), "dd/MM/yyyy")
                     Strhtml.AppendLine("<td style='padding-left: 1%;'>" & submitDate & "</td>")
-                    Strhtml.AppendLine("<td align='right'>" & ESEclaimRow("rem_no") & "</td>")
+                    Strhtml.AppendLine("<td align='right'>" & HttpUtility.HtmlEncode(ESEclaimRow("rem_no")) & "</td>")
                     Strhtml.AppendLine("<td></td>")
 
-                    Strhtml.AppendLine("<td >" & ESEclaimRow("FILENAME") & "</td>")
+                    Strhtml.AppendLine("<td >" & HttpUtility.HtmlEncode(ESEclaimRow("FILENAME")) & "</td>")
                     Strhtml.AppendLine("<td align='right'>" & FormatNumber(CDbl(ESEclaimRow("NETAMT")), 2) & "</td>")
                     If ESEclaimRow("PAIDAMT") = 0 Then
                         Strhtml.AppendLine("<td align='right'>0.0</td>")
@@ -297,7 +298,7 @@ Partial Public Class InsAjaxRequest
             End If
             If i = 0 Then
                 Strhtml.AppendLine("<tr style='cursor:default'>")
-                Strhtml.AppendLine("<td colspan='9' style='text-align:left'>No Data Found !</td>")
+                Strhtml.AppendLine("<td colspan='10' style='text-align:left'>No Data Found !</td>")
                 Strhtml.AppendLine("</tr>")
             End If
             Strhtml.AppendLine("        </tbody></table>")

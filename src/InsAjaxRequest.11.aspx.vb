@@ -404,8 +404,8 @@ Partial Class InsAjaxRequest
                 End If
                 strbuild.AppendLine("        </tbody></table>")
                 strbuild.AppendLine("    </div>")
-                strbuild.AppendLine(" </div>")
             End If
+            strbuild.AppendLine(" </div>")
             Dim _Reimpending As Integer = 0
             Dim dtmum As Integer
             Dim _Numarray As String = ""

@@ -104,7 +104,7 @@ Partial Public Class InsAjaxRequest
                 If Not IsDBNull(dr("DayAge")) Then
                     If dr("DayAge") > 0 Then str = str & "<span style='color:orangered;'>" & dr("DayAge") & "</span>" & "D"
                 End If
-                SBHTML.AppendLine("<td>" & str & " / " & GetGender(dr("Sex")) & "</td>")
+                SBHTML.AppendLine("<td>" & str & " / " & GetGender("" & dr("Sex")) & "</td>")
                 If Not IsDBNull(dr("IPOP")) Then
                     SBHTML.AppendLine("<td>" & Server.HtmlEncode(StrConv(dr("IPOP"), VbStrConv.Uppercase)) & "</td>")
                 Else
@@ -120,7 +120,8 @@ Partial Public Class InsAjaxRequest
 
                 If Not IsDBNull(dr("INS_DATE")) Then
                     SBHTML.AppendLine("<td>" & Server.HtmlEncode(StrConv(dr("INS_DATE"), VbStrConv.ProperCase)) & "</td>")
-
+                Else
+                    SBHTML.AppendLine("<td></td>")
                 End If
                 Dim onClickStr As String = ""
                 ' Only H and L map to a label. Any other or null priority gives an empty cell.

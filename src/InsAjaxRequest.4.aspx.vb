@@ -64,10 +64,9 @@ Partial Public Class InsAjaxRequest
                     FromDt = FromDt.AddDays(-CDbl(PeriodRange))
                     If CDbl(DayDiff) < 0 Then
                         PrevDate = DateAdd(DateInterval.Day, -CDbl(PeriodRange), Now)
-                        ' Now carries the time of day. The date is therefore written as dd/MM/yyyy
-                        ' and converted back, which drops the time before it becomes the lower
+                        ' Now carries the time of day, which is dropped before it becomes the lower
                         ' bound.
-                        FromDt = CDate(PrevDate.ToString("dd/MM/yyyy"))
+                        FromDt = PrevDate.Date
                     End If
                 End If
             ElseIf Not Common.ConvertToDate(fromDate, FromDt, "dd/MM/yyyy") Then
@@ -386,7 +385,6 @@ Partial Public Class InsAjaxRequest
                     ' same cell.
                     Sb.AppendLine("<td style='width:5px'>" & IIf(IsDBNull(dr("sfilepath")), "", "<img title='Claim Form Attached' src='../img/Attach.png' style='width:16px;' id='img_PatientAttach' />") & "" & IIf(IsDBNull(dr("apprfilepath")), "", "  <img title='Approved Files' src='../img/attach_grey.png' style='width:16px;' id='img_PatientAttachement' />") & "</td>")
                     Sb.AppendLine("</tr>")
-                    Sb.AppendLine("</tr>")
 
                 Next
 
@@ -472,7 +470,7 @@ Partial Public Class InsAjaxRequest
 
                     ' ageinfo goes in without HtmlText because it holds the span markup built
                     ' above around numeric values.
-                    Sb.AppendLine("<td>" & ageinfo & " / " & GetGender(dr("Sex")) & "</td>")
+                    Sb.AppendLine("<td>" & ageinfo & " / " & GetGender("" & dr("Sex")) & "</td>")
                     Sb.AppendLine("<td style='width:5px'></td>")
                     If Not IsDBNull(dr("SRC_DESC")) Then
                         Dim st As String = StrConv(dr("SRC_DESC"), vbProperCase).ToString()
@@ -554,7 +552,7 @@ Partial Public Class InsAjaxRequest
                     ElseIf dr("INS_STATUS") = "E" Then
                         Sb.AppendLine("<td><div class='Completed Legend1 LGShadow' style='background: rgba(88, 77, 252, 0.39) !important' title='Internal Query Replied'>Int. Query Replied</div></td>")
                     ElseIf dr("INS_STATUS") = "W" Then
-                        Sb.AppendLine("<td><div class='Completed Legend1 LGShadow' style='background: #CCC !important' title='Internal Query Replied'>Ext. Query Submitted</div></td>")
+                        Sb.AppendLine("<td><div class='Completed Legend1 LGShadow' style='background: #CCC !important' title='External Query Submitted'>Ext. Query Submitted</div></td>")
                     End If
                     Sb.AppendLine("<td>")
 
@@ -627,16 +625,15 @@ Partial Public Class InsAjaxRequest
                     Sb.AppendLine("<td style='width:5px'>" & IIf(IsDBNull(dr("sfilepath")), "", "<img title='Claim Form Attached' src='../img/Attach.png' style='width:16px;' id='img_SentPatientAttachement' />") & "" & IIf(IsDBNull(dr("apprfilepath")), "", "  <img title='Approved Files' src='../img/attach_grey.png' style='width:16px;' id='img_PatientAttachement' />") & "</td>")
 
                     Sb.AppendLine("</tr>")
-                    Sb.AppendLine("</tr>")
                 Next
                 If countforward = 0 Then
                     Sb.AppendLine("<tr>")
                     Sb.AppendLine("<td colspan='22' style='text-align:center'>No  Surgery Requests !</td>")
                     Sb.AppendLine("</tr>")
                 End If
+                Sb.AppendLine("        </tbody></table>")
+                Sb.AppendLine("    </div>")
             End If
-            Sb.AppendLine("        </tbody></table>")
-            Sb.AppendLine("    </div>")
             Sb.AppendLine(" </div>")
 
             Dim countforall As Integer = 0

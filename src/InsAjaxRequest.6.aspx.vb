@@ -281,6 +281,7 @@ Partial Public Class InsAjaxRequest
                         Strfilling.AppendLine("<td style='width:5px'></td>")
                         If Not IsDBNull(dr("INS_DATE")) Then
                             Strfilling.AppendLine("<td>" & HtmlText(StrConv((IIf(IsDBNull(dr("INS_DATE")), "", dr("INS_DATE"))), VbStrConv.ProperCase)) & "</td>")
+                        Else : Strfilling.AppendLine("<td></td>")
                         End If
                         Strfilling.AppendLine("<td style='width:5px'></td>")
                         class_gen = ""
@@ -480,7 +481,7 @@ Partial Public Class InsAjaxRequest
                         ElseIf dr("INC_CLOSE") = "E" Then
                             Strfilling.AppendLine("<td><div class='Completed Legend1 LGShadow' style='background: rgba(88, 77, 252, 0.39) !important' title='Internal Query Replied'>Int. Query Replied</div></td>")
                         ElseIf dr("INC_CLOSE") = "W" Then
-                            Strfilling.AppendLine("<td><div class='Completed Legend1 LGShadow' style='background: #CCC !important' title='Internal Query Replied'>Ext. Query Submitted</div></td>")
+                            Strfilling.AppendLine("<td><div class='Completed Legend1 LGShadow' style='background: #CCC !important' title='External Query Submitted'>Ext. Query Submitted</div></td>")
                         End If
 
 
@@ -497,8 +498,8 @@ Partial Public Class InsAjaxRequest
                     Strfilling.AppendLine("        </tbody></table>")
                     Strfilling.AppendLine("    </div>")
 
-                    Strfilling.AppendLine(" </div>")
                 End If
+                Strfilling.AppendLine(" </div>")
             End If
             ' All the markup is written in one call at the end. An exception before this point
             ' leaves nothing from this method in the response.

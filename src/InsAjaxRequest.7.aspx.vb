@@ -214,6 +214,8 @@ Partial Public Class InsAjaxRequest
                     sb.AppendLine("<td style='width:5px'></td>")
                     If Not IsDBNull(dr("BKD_DATE")) Then
                         sb.AppendLine("<td>" & HtmlText(StrConv(dr("BKD_DATE"), VbStrConv.ProperCase)) & "</td>")
+                    Else
+                        sb.AppendLine("<td style='width:5px'></td>")
                     End If
 
                     strout = ""
@@ -245,7 +247,6 @@ Partial Public Class InsAjaxRequest
                         sb.AppendLine("<td><div class='Completed Legend1 LGShadow' style='background: rgba(88, 77, 252, 0.39) !important' title='Internal Query Replied'>Int. Query Replied</div></td>")
                     End If
 
-                    sb.AppendLine("</tr>")
                     sb.AppendLine("</tr>")
                 Next dr
                 ' With no rows, a single message row spans every column.
@@ -316,7 +317,7 @@ Partial Public Class InsAjaxRequest
                         If dr2("DayAge") > 0 Then strGender = strGender & "<span style='color:orangered;'>" & dr2("DayAge") & "</span>" & "D"
                     End If
                     ' The age parts are followed by " / " and whatever GetGender returns for Sex.
-                    sb.AppendLine("<td>" & strGender & " / " & GetGender(dr2("Sex")) & "</td>")
+                    sb.AppendLine("<td>" & strGender & " / " & GetGender("" & dr2("Sex")) & "</td>")
 
                     sb.AppendLine("<td style='width:5px'></td>")
                     If Not IsDBNull(dr2("SRC_DESC")) Then
@@ -383,10 +384,9 @@ Partial Public Class InsAjaxRequest
                     ElseIf dr2("INS_STATUS") = "E" Then
                         sb.AppendLine("<td><div class='Completed Legend1 LGShadow' style='background: rgba(88, 77, 252, 0.39) !important' title='Internal Query Replied'>Int. Query Replied</div></td>")
                     ElseIf dr2("INS_STATUS") = "W" Then
-                        sb.AppendLine("<td><div class='Completed Legend1 LGShadow' style='background: #CCC !important' title='Internal Query Replied'>Ext. Query Submitted</div></td>")
+                        sb.AppendLine("<td><div class='Completed Legend1 LGShadow' style='background: #CCC !important' title='External Query Submitted'>Ext. Query Submitted</div></td>")
                     End If
 
-                    sb.AppendLine("</tr>")
                     sb.AppendLine("</tr>")
                 Next dr2
                 If TotalRow = 0 Then
@@ -395,9 +395,9 @@ Partial Public Class InsAjaxRequest
                     sb.AppendLine("</tr>")
                 End If
 
+                sb.AppendLine("        </tbody></table>")
+                sb.AppendLine("    </div>")
             End If
-            sb.AppendLine("        </tbody></table>")
-            sb.AppendLine("    </div>")
             ' Closes DivDashBoardOP, which was opened before the pending section.
             sb.AppendLine(" </div>")
 

@@ -327,6 +327,7 @@ Partial Public Class InsAjaxRequest
                         StrBuil.AppendLine("<td style='width:5px'></td>")
                     Else
                         StrBuil.AppendLine("<td style='width:5px'></td>")
+                        StrBuil.AppendLine("<td style='width:5px'></td>")
                     End If
                     PolicyName = StrConv(drItem("PolicyName"), VbStrConv.ProperCase).ToString()
 
@@ -334,7 +335,7 @@ Partial Public Class InsAjaxRequest
                     ' and doctor columns.
                     StrBuil.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HttpUtility.HtmlEncode(StrConv(drItem("PolicyName"), VbStrConv.ProperCase)) & "'>" & HttpUtility.HtmlEncode(StrConv(drItem("PolicyName"), VbStrConv.ProperCase)) & "</td>")
                     PolicyName = StrConv(drItem("PolicyName"), VbStrConv.ProperCase).ToString()
-                    StrBuil.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HttpUtility.HtmlEncode(StrConv(drItem("PolicyName"), VbStrConv.ProperCase)) & "'>" & HttpUtility.HtmlEncode(StrConv(drItem("PolicyName"), VbStrConv.ProperCase)) & "</td>")
+                    StrBuil.AppendLine("<td style='width:5px'></td>")
                     AttribStr = ""
                     PolicyNo = StrConv(drItem("PolicyNo"), VbStrConv.ProperCase).ToString()
                     ' Policy numbers are proper-cased here, not upper-cased as in the pending
@@ -402,10 +403,9 @@ Partial Public Class InsAjaxRequest
 
                 StrBuil.AppendLine("        </tbody></table>")
                 StrBuil.AppendLine("    </div>")
-                ' This closes the outer DivDashBoardOP opened before the pending table. When
-                ' FilterBy selects only the pending table, this closing tag is not written.
-                StrBuil.AppendLine(" </div>")
             End If
+            ' This closes the outer DivDashBoardOP opened before the pending table.
+            StrBuil.AppendLine(" </div>")
 
 
             ' The finished builder is also kept in the page-level field, besides being written to

@@ -351,7 +351,7 @@ Partial Public Class InsAjaxRequest
             StrBuild.AppendLine("           <tr>")
 
             StrBuild.AppendLine("               <td style='width23%'>")
-            _ProcedureRequestDt = _InsuranceBLL.GetProcedureRequests(CDate(Fdate), CDate(Tdate), "ALL", "", "", "", "", "ALL", "ALL")
+            _ProcedureRequestDt = _InsuranceBLL.GetProcedureRequests(StartDate, EndDate, "ALL", "", "", "", "", "ALL", "ALL")
             ' The chart element sits inside the first table cell, and its set children are the
             ' bars.
             StrBuild.AppendLine("<chart caption='Procedure Request' xAxisName='Status' ")
@@ -393,10 +393,9 @@ Partial Public Class InsAjaxRequest
             StrBuild.AppendLine("       </tbody>")
             StrBuild.AppendLine("   </table>")
             StrBuild.AppendLine("</div>")
-            ' Surgery requests take the parsed StartDate and EndDate directly.
             _SurgeryRequestDt = _InsuranceBLL.GetSurgeryRequests("ALL", "", "", "", "", StartDate, EndDate, "", "")
 
-            _PreApprovalRequestDt = _InsuranceBLL.GetPreapprovalRequestList(CDate(Fdate), CDate(Tdate), "ALL", "", "", "")
+            _PreApprovalRequestDt = _InsuranceBLL.GetPreapprovalRequestList(StartDate, EndDate, "ALL", "", "", "")
             Response.Write(StrBuild.ToString)
 
 

@@ -75,7 +75,7 @@ Partial Class InsAjaxRequest
 
                     If Perdays < 0 Then
                         Dim newback As DateTime = DateAdd(DateInterval.Day, -percentdays, Date.Now)
-                        mnthfromdate = newback.ToString("dd/MM/yyyy")
+                        mnthfromdate = newback.Date
                     End If
                 End If
 
@@ -775,9 +775,9 @@ Partial Class InsAjaxRequest
                             If APPROVED = TOTAL Then
                                 sb.AppendLine("<td><div title='Fully Approved' class='Arrived RowLegend'>Completed(F)</div></td>")
                             ElseIf PENDING > 0 And (APPROVED + REJECTED) > 0 Then
-                                If APPROVED + PENDING + REJECTED = TOTAL Then
+                                If APPROVED > 0 And APPROVED + PENDING + REJECTED = TOTAL - NOTREQUIRED Then
                                     sb.AppendLine("<td><div class='Pre-Consult_pro RowLegend'  title='Partialy Approved/Pending/Rejected' id='divLegendpart_appr' style='background: #97d0d0 !important'>Partialy Approved</div></td>")
-                                ElseIf PENDING + REJECTED = TOTAL Then
+                                ElseIf PENDING + REJECTED = TOTAL - NOTREQUIRED Then
                                     sb.AppendLine("<td><div class='Pre-Consult_pro RowLegend'  title='Partialy Pending/Rejected' id='divLegendpart_rej' style='background: #c3f8f8 !important'>Partialy Rejected</div></td>")
                                 End If
                             ElseIf PENDING = 0 Then
@@ -801,7 +801,7 @@ Partial Class InsAjaxRequest
                         ElseIf drow("INC_CLOSE") = "E" Then
                             sb.AppendLine("<td><div class='Completed RowLegend'style='background: rgba(88, 77, 252, 0.39) !important' title='Internal Query Replied'>Int. Query Replied</div></td>")
                         ElseIf drow("INC_CLOSE") = "W" Then
-                            sb.AppendLine("<td><div class='Completed RowLegend' style='background: #CCC !important' title='Internal Query Submitted'>Ext. Query Submitted</div></td>")
+                            sb.AppendLine("<td><div class='Completed RowLegend' style='background: #CCC !important' title='External Query Submitted'>Ext. Query Submitted</div></td>")
 
                         End If
                         sb.AppendLine("<td>")
@@ -866,8 +866,8 @@ Partial Class InsAjaxRequest
                     End If
                     sb.AppendLine("        </tbody></table>")
                     sb.AppendLine("    </div>")
-                    sb.AppendLine(" </div>")
                 End If
+                sb.AppendLine(" </div>")
 
                 Dim totcount As Integer = 0
                 Dim brflead As String = ""

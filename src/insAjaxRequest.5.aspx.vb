@@ -227,6 +227,7 @@ Partial Public Class InsAjaxRequest
                         oStr.AppendLine("<td style='width:5px'></td>")
                     Else
                         oStr.AppendLine("<td style='width:5px'></td>")
+                        oStr.AppendLine("<td style='width:5px'></td>")
                     End If
                     MyPgeVars = ""
 
@@ -508,15 +509,16 @@ Partial Public Class InsAjaxRequest
                         oStr.AppendLine("<td style='width:5px'></td>")
                     Else
                         oStr.AppendLine("<td style='width:5px'></td>")
+                        oStr.AppendLine("<td style='width:5px'></td>")
                     End If
 
-                    Dim PolName As String = StrConv(row("PolicyName"), VbStrConv.ProperCase).ToString()
+                    Dim PolName As String = StrConv("" & row("PolicyName"), VbStrConv.ProperCase).ToString()
                     If PolName.Length > 20 Then
                         oStr.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HttpUtility.HtmlEncode(StrConv(row("PolicyName"), VbStrConv.ProperCase)) & "'>" & HttpUtility.HtmlEncode(PolName) & "")
                         oStr.AppendLine("</td>")
 
                     Else
-                        oStr.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' >" & HttpUtility.HtmlEncode(StrConv(row("PolicyName"), VbStrConv.ProperCase)) & "")
+                        oStr.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' >" & HttpUtility.HtmlEncode(PolName) & "")
                         oStr.AppendLine("</td>")
                     End If
                     oStr.AppendLine("<td style='width:5px'></td>")
@@ -670,8 +672,8 @@ Partial Public Class InsAjaxRequest
                 oStr.AppendLine("        </tbody></table>")
                 oStr.AppendLine("    </div>")
 
-                oStr.AppendLine(" </div>")
             End If
+            oStr.AppendLine(" </div>")
 
             ' Despite the name, this is an integer running total of the status counts below.
             Dim strStIdAppCount As Integer = 0

@@ -98,6 +98,15 @@ Public Class PreapprovalTests
         Assert.Equal(3 + 6, Count(body, "class='PLink'"))
         Assert.Contains("Mr. Deepak Rao", body)
         Assert.DoesNotContain("Hari Das", body)
+        Dim general = body.Substring(body.IndexOf("<h1>Pre-Approval Requests"))
+        Assert.Contains("title='Star Health'>Star Health</td>", general)
+
+        ' Request 8 has a short TPA name and no insurer.
+        Dim may = Ask("INS_DashBoardPreRequest", "FromDate=01/05/2025", "ToDate=31/05/2025")
+        general = may.Substring(may.IndexOf("<h1>Pre-Approval Requests"))
+        Assert.Contains("<td title='Mdi'>Mdi</td>", general)
+        Dim row = general.Split({"<tr>"}, StringSplitOptions.None).Single(Function(r) r.Contains("data-ReqNo='8'"))
+        Assert.Equal(Count(general.Substring(0, general.IndexOf("</thead>")), "</th>"), Count(row, "</td>"))
 
         Dim submitted = Ask("INS_DashBoardPreRequest", "FromDate=01/03/2025", "ToDate=31/03/2025", "FilterBy=WEQS")
         Assert.Equal(1, Count(submitted, "class='PLink'"))

@@ -58,9 +58,10 @@ Public Class ProcedureTests
         Dim body = Ask("INS_PSRequestPRO", "fromDate=01/03/2024", "todate=31/03/2024", "FilterBy=SP")
         Assert.DoesNotContain("Pending Procedure Request List", body)
         Assert.Contains(">Completed(F)<", RowOf(body, "PR304"))
+        ' Y, N and a not required line.
         Assert.Contains(">Partialy Approved<", RowOf(body, "PR305"))
-        ' N and R with nothing approved still gives Partialy Approved: A + P + R = TOTAL is tested first.
-        Assert.Contains(">Partialy Approved<", RowOf(body, "PR306"))
+        ' N and R with nothing approved.
+        Assert.Contains(">Partialy Rejected<", RowOf(body, "PR306"))
         Assert.Contains(">Completed(R)<", RowOf(body, "PR307"))
         Assert.Contains(">Sent<", RowOf(body, "PR308"))
         Assert.DoesNotContain("PR309", body)

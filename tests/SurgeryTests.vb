@@ -38,6 +38,13 @@ Public Class SurgeryTests
         Assert.Contains("http://localhost/images/PatientPhoto/p401.jpg", parts(0))
         Assert.Equal(7, Slnos(parts(1)).Length)
         Assert.Contains(" / Female", parts(1))
+        ' SR403 has no booked date.
+        Assert.Equal(Cells(parts(0), "SR401"), Cells(parts(0), "SR403"))
+        ' Short TPA and insurer names are shown.
+        Dim may = Ask("INS_DashBoardPSRequestSUR", "fromDate=01/05/2025", "todate=31/05/2025")
+        Assert.Contains("<td title='Mdi'>Mdi</td>", may)
+        Assert.Contains("title='Lic'>Lic</td>", may)
+        AssertBalanced(Ask("INS_DashBoardPSRequestSUR", "fromDate=01/03/2025", "todate=31/03/2025", "FilterBy=PS"))
 
         Dim empty = Ask("INS_DashBoardPSRequestSUR", "fromDate=01/01/2024", "todate=31/01/2024")
         Assert.Contains("No Pending Surgery Requests !", empty)
@@ -49,6 +56,7 @@ Public Class SurgeryTests
         Dim body = Ask("INS_PSRequestSUR", "fromDate=01/03/2025", "todate=31/03/2025", "FilterBy=IS")
         Assert.Equal({"SR402"}, Slnos(body))
         Assert.DoesNotContain("<h1>Surgery List", body)
+        AssertBalanced(body)
 
         body = Ask("INS_PSRequestSUR", "fromDate=01/03/2025", "todate=31/03/2025", "FilterBy=WS")
         Assert.Equal({"SR406"}, Slnos(body))
@@ -71,6 +79,22 @@ Public Class SurgeryTests
         ' The page reaches back the 30 days of inc_periodrange on any day of the month.
         Dim parts = Sections(Ask("INS_PSRequestSUR"))
         Assert.Equal({"SR410"}, Slnos(parts(0)))
+    End Sub
+
+    ''' <summary>
+    ''' The number of cells in the row of the request.
+    ''' </summary>
+    Private Shared Function Cells(ByVal part As String, ByVal slno As String) As Integer
+        Return Text.RegularExpressions.Regex.Matches(part.Split({"<tr>"}, StringSplitOptions.None).Single(Function(r) r.Contains("data-Slno='" & slno & "'")), "</td>").Count
+    End Function
+
+    ''' <summary>
+    ''' Each table and div of the body is closed once.
+    ''' </summary>
+    Private Shared Sub AssertBalanced(ByVal body As String)
+        For Each tag In {"table", "div"}
+            Assert.Equal(Text.RegularExpressions.Regex.Matches(body, "<" & tag & "\b").Count, Text.RegularExpressions.Regex.Matches(body, "</" & tag & ">").Count)
+        Next
     End Sub
 
     ''' <summary>

@@ -8,12 +8,14 @@ INSERT INTO patient VALUES
 INSERT INTO tpa VALUES
     ('T01', 'MEDI ASSIST', 'T', 'Medi Assist Payer'),
     ('T02', 'VIDAL HEALTH', 'T', 'Vidal Payer'),
-    ('C01', 'MEDI CORP', 'C', 'Medi Corp Payer');
+    ('C01', 'MEDI & CORP', 'C', 'Medi Corp Payer'),
+    ('T03', 'MDI', 'T', 'Mdi Payer');
 
 INSERT INTO insurance_company VALUES
     ('I01', 'STAR HEALTH', 'T01'),
     ('I02', 'UNITED INDIA', 'T01'),
-    ('I03', 'NEW INDIA', 'T02');
+    ('I03', 'NEW INDIA', 'T02'),
+    ('I04', 'LIC', 'T03');
 
 INSERT INTO policy VALUES
     ('P01', 'Family Floater', 'I01', 'T01'),
@@ -81,6 +83,7 @@ INSERT INTO procedure_line (inc_slno, pdc_desc, prn_qty, scn_oprate, scn_discoun
     ('PR304', 'Stent', 1, 900, 0, 900, 'Y', '2024-03-06', 'AC304', '2024-04-06', NULL),
     ('PR305', 'Arthroscopy', 1, 5000, 0, 5000, 'Y', '2024-03-07', 'AC305', NULL, NULL),
     ('PR305', 'Physiotherapy', 5, 400, 0, 2000, 'N', NULL, NULL, NULL, NULL),
+    ('PR305', 'Dressing', 1, 100, 0, 100, 'X', NULL, NULL, NULL, NULL),
     ('PR306', 'Endoscopy', 1, 3000, 0, 3000, 'N', NULL, NULL, NULL, NULL),
     ('PR306', 'Biopsy', 1, 2500, 0, 2500, 'R', '2024-03-08', NULL, NULL, 'not covered'),
     ('PR307', 'Echo', 1, 1200, 0, 1200, 'Y', '2024-03-09', 'AC307', NULL, NULL),
@@ -109,7 +112,8 @@ INSERT INTO surgery_request VALUES
     ('SR407', '0000000401', 'SPINAL FUSION', 'T01', 'I01', 'D01', 'ICU', '2025-03-25', '2025-03-05', 'R', NULL, NULL, NULL, NULL),
     ('SR408', '0000000401', 'BYPASS SURGERY', 'T01', 'I01', 'D01', 'ICU', '2025-04-01', '2025-03-06', 'P', NULL, NULL, NULL, NULL),
     ('SR409', '0000000402', 'HIP REPLACEMENT', 'T02', 'I03', 'D02', 'ICU', '2025-02-28', '2025-02-01', 'A', NULL, NULL, NULL, NULL),
-    ('SR410', '0000000402', 'SINUS SURGERY', 'T02', 'I03', 'D02', 'WARD A', current_date - 10, current_date - 12, 'P', NULL, NULL, NULL, NULL);
+    ('SR410', '0000000402', 'SINUS SURGERY', 'T02', 'I03', 'D02', 'WARD A', current_date - 10, current_date - 12, 'P', NULL, NULL, NULL, NULL),
+    ('SR411', '0000000403', 'GRAFT', 'T03', 'I04', 'D01', 'ICU', '2025-05-10', '2025-05-01', 'P', NULL, NULL, NULL, NULL);
 
 -- Pre-approval requests
 INSERT INTO patient VALUES
@@ -125,7 +129,8 @@ INSERT INTO preapproval_request VALUES
     (4, '0000000501', 'T01', 'I01', 'P02', 'card501', 'D01', 'B-12', 4, '2025-03-12', 30000, 'S', NULL, NULL, NULL, NULL, NULL),
     (5, '0000000502', 'T02', 'I03', 'P03', 'card502', NULL, 'B-20', 2, '2025-03-15', 12000, 'W', NULL, NULL, NULL, NULL, NULL),
     (6, '0000000503', 'T01', 'I02', NULL, 'card503', 'D03', NULL, 1, '2025-03-18', 7000, 'E', 'I', NULL, NULL, NULL, NULL),
-    (7, '0000000504', 'T02', 'I03', 'P03', 'card504', 'D02', 'B-30', 5, '2025-06-01', 40000, 'N', NULL, NULL, NULL, NULL, NULL);
+    (7, '0000000504', 'T02', 'I03', 'P03', 'card504', 'D02', 'B-30', 5, '2025-06-01', 40000, 'N', NULL, NULL, NULL, NULL, NULL),
+    (8, '0000000504', 'T03', NULL, NULL, 'card504', 'D02', NULL, 1, '2025-05-10', 5000, 'S', NULL, NULL, NULL, NULL, NULL);
 
 INSERT INTO preapproval_extension VALUES
     (2, 2, '2025-03-08', 5000, '2025-03-09', 'EXT9', 4000);
@@ -138,14 +143,15 @@ INSERT INTO patient VALUES
     ('0000000601', 'Mr.', 'Faisal Rahman', 'M', '1979-06-14', 'GE', NULL),
     ('0000000602', 'Mrs.', 'Gita Menon', 'F', '1985-09-02', 'GE', NULL);
 
--- Files: the range 01/03/2024-31/03/2024 holds 1, 2 and 3 (3 by its re-submission date); 4 is a
--- day before it, 5 is re-submitted a day after it though first submitted inside it.
+-- Files: the range 01/03/2024-31/03/2024 holds 1, 2, 3 and 6 (3 and 6 by their re-submission
+-- dates); 4 is a day before it, 5 is re-submitted a day after it though first submitted inside it.
 INSERT INTO ec_file (ecf_filename, ecf_remno, ecf_status, ecf_subdate, ecf_resubdate, ecf_netamt, ecf_paidamt, ecf_rejamt, ecf_reccount) VALUES
     ('claims_0301.xml', 'R-101', 0, '2024-03-01', NULL, 5000, 4000, 1000, 12),
     ('claims_0331.xml', NULL, 2, '2024-03-31', NULL, 2500, 0, 0, 5),
     ('resub_0315.xml', 'R-103', 1, '2024-02-10', '2024-03-15', 1200, 0, 1200, 3),
     ('claims_0229.xml', 'R-104', 0, '2024-02-29', NULL, 700, 700, 0, 2),
-    ('resub_0401.xml', 'R-105', 1, '2024-03-05', '2024-04-01', 900, 0, 900, 1);
+    ('resub_0401.xml', 'R-105', 1, '2024-03-05', '2024-04-01', 900, 0, 900, 1),
+    ('R&D_0320.xml', 'R-106', 1, '2024-03-01', '2024-03-20', 600, 0, 600, 2);
 
 INSERT INTO ec_held_bill VALUES
     ('INV601', 'S', '0000000601', '2024-03-01', 1500, 'I01', 'T01', 'GOLD'),
@@ -154,7 +160,7 @@ INSERT INTO ec_held_bill VALUES
     ('INV604', 'S', '0000000602', '2024-02-29', 100, 'I01', 'T01', 'GOLD'),
     ('INV605', 'S', '0000000601', '2024-04-01', 200, 'I01', 'T01', 'GOLD'),
     ('INV611', 'R', '0000000601', '2024-03-10', 2000, 'I03', 'T02', 'GOLD'),
-    ('INV612', 'R', '0000000602', '2024-03-20', 450, 'I01', NULL, 'VIP');
+    ('INV612', 'R', '0000000602', '2024-03-20', 450, 'I01', NULL, 'VIP & STAFF');
 
 INSERT INTO ec_submission VALUES
     ('SUB601', 'T01', 'I01', 'DHPO-1', 4, 5200, '2024-03-01'),
