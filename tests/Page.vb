@@ -16,4 +16,11 @@ Public Module Page
         Return Client.GetStringAsync(Environment.GetEnvironmentVariable("INS_URL") & "?" & query).Result
     End Function
 
+    ''' <summary>
+    ''' The table row (from one "&lt;tr&gt;" to the next) that holds the text.
+    ''' </summary>
+    Public Function RowOf(ByVal body As String, ByVal text As String) As String
+        Return body.Split({"<tr>"}, StringSplitOptions.None).Single(Function(r) r.Contains(text))
+    End Function
+
 End Module

@@ -105,8 +105,7 @@ Public Class PreapprovalTests
         Dim may = Ask("INS_DashBoardPreRequest", "FromDate=01/05/2025", "ToDate=31/05/2025")
         general = may.Substring(may.IndexOf("<h1>Pre-Approval Requests"))
         Assert.Contains("<td title='Mdi'>Mdi</td>", general)
-        Dim row = general.Split({"<tr>"}, StringSplitOptions.None).Single(Function(r) r.Contains("data-ReqNo='8'"))
-        Assert.Equal(Count(general.Substring(0, general.IndexOf("</thead>")), "</th>"), Count(row, "</td>"))
+        Assert.Equal(Count(general.Substring(0, general.IndexOf("</thead>")), "</th>"), Count(RowOf(general, "data-ReqNo='8'"), "</td>"))
 
         Dim submitted = Ask("INS_DashBoardPreRequest", "FromDate=01/03/2025", "ToDate=31/03/2025", "FilterBy=WEQS")
         Assert.Equal(1, Count(submitted, "class='PLink'"))

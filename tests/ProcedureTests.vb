@@ -2,13 +2,6 @@ Imports System.IO
 
 Public Class ProcedureTests
 
-    ''' <summary>
-    ''' The table row (from one "&lt;tr&gt;" to the next) that holds the text.
-    ''' </summary>
-    Private Shared Function RowOf(ByVal body As String, ByVal text As String) As String
-        Return body.Split({"<tr>"}, StringSplitOptions.None).Single(Function(r) r.Contains(text))
-    End Function
-
     <Fact>
     Public Sub DashboardCountsPendingSentAndCompletedRequestsOfTheRange()
         Dim body = Ask("INS_DASHBOARD", "Fdate=01/03/2024", "Tdate=31/03/2024")

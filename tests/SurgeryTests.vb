@@ -85,7 +85,7 @@ Public Class SurgeryTests
     ''' The number of cells in the row of the request.
     ''' </summary>
     Private Shared Function Cells(ByVal part As String, ByVal slno As String) As Integer
-        Return Text.RegularExpressions.Regex.Matches(part.Split({"<tr>"}, StringSplitOptions.None).Single(Function(r) r.Contains("data-Slno='" & slno & "'")), "</td>").Count
+        Return Text.RegularExpressions.Regex.Matches(RowOf(part, "data-Slno='" & slno & "'"), "</td>").Count
     End Function
 
     ''' <summary>
