@@ -21,7 +21,7 @@ Partial Class InsAjaxRequest
         Dim insbll As New InsuranceBLL
         Dim OPbll As New OutPatientBLL
         Dim apptbll As New AppointmentBLL
-        Dim servicestartdate As Date
+        Dim mnthtodate As Date
 
         Dim ds As New DataTable
         Dim sb As New StringBuilder()
@@ -30,7 +30,7 @@ Partial Class InsAjaxRequest
         Dim indb As String
 
         Dim setbll As New SettingsBLL()
-        Dim obj As New HospitalSettingsDto()
+        Dim hospSettings As New HospitalSettingsDto()
 
         Dim Rbll As New ReferenceBLL
         Dim INRbll As New InvestigationBLL
@@ -44,7 +44,7 @@ Partial Class InsAjaxRequest
         If FilterBy = "" Or FilterBy = "undefined" Then FilterBy = "ALL"
 
         Try
-            obj = setbll.GetHospitalSettings()
+            hospSettings = setbll.GetHospitalSettings()
 
             Dim bllob As New InsuranceBLL
             Dim dsweb As Data.DataTable = bllob.Getweblink()
@@ -57,7 +57,7 @@ Partial Class InsAjaxRequest
 
             Dim dsCdoc As New DataTable
             Dim dtProcData As New DataTable
-            Dim doctorCharge As New DataTable
+            Dim dtMarks As New DataTable
             Dim mnthfromdate As Date
             indb = ""
 
@@ -68,14 +68,13 @@ Partial Class InsAjaxRequest
                 ' With no row, or a null range, the start stays at today.
                 If (dsmnth.Rows.Count > 0 Or Not dsmnth.Rows.Count = 0) AndAlso Not IsDBNull(dsmnth.Rows(0).Item("INC_PERIODRANGE")) Then
                     Dim Perdays As String
-                    Dim percentdays As Double
-                    percentdays = CDbl(IIf(IsDBNull(dsmnth.Rows(0).Item("INC_PERIODRANGE")), "", dsmnth.Rows(0).Item("INC_PERIODRANGE")))
-                    Perdays = mnthfromdate.Day - percentdays
-                    mnthfromdate = mnthfromdate.AddDays(-percentdays)
+                    Dim perioddays As Double
+                    perioddays = CDbl(IIf(IsDBNull(dsmnth.Rows(0).Item("INC_PERIODRANGE")), "", dsmnth.Rows(0).Item("INC_PERIODRANGE")))
+                    Perdays = mnthfromdate.Day - perioddays
+                    mnthfromdate = mnthfromdate.AddDays(-perioddays)
 
                     If Perdays < 0 Then
-                        Dim newback As DateTime = DateAdd(DateInterval.Day, -percentdays, Date.Now)
-                        mnthfromdate = newback.Date
+                        mnthfromdate = DateAdd(DateInterval.Day, -perioddays, Date.Now).Date
                     End If
                 End If
 
@@ -86,11 +85,11 @@ Partial Class InsAjaxRequest
                 End If
             End If
             If todate = "" Then
-                servicestartdate = Date.Today
+                mnthtodate = Date.Today
             Else
                 ' An unparseable to-date falls back to the from-date, which gives a one-day range.
-                If gn.ConvertToDate(todate, servicestartdate, "dd/MM/yyyy") = False Then
-                    servicestartdate = mnthfromdate
+                If gn.ConvertToDate(todate, mnthtodate, "dd/MM/yyyy") = False Then
+                    mnthtodate = mnthfromdate
                 End If
             End If
             If ptno <> "" Then
@@ -105,12 +104,12 @@ Partial Class InsAjaxRequest
             ' above have been applied. The queries receive whatever these calls leave in place, so
             ' moving or removing them changes the range.
             gn.ConvertToDate(fromDate, mnthfromdate, "dd/MM/yyyy")
-            gn.ConvertToDate(todate, servicestartdate, "dd/MM/yyyy")
+            gn.ConvertToDate(todate, mnthtodate, "dd/MM/yyyy")
             Dim url As String
             Dim nsubmenuid As Object
             Dim module1 As Object
-            Dim SubmenuId As Object
-            Dim NMainmenu As Object
+            Dim MainMenuId As Object
+            Dim MenuUrl As Object
 
             Dim DtMenu As New DataTable
             ' The PATIENT_SEARCH menu row supplies the base of the View Patient Record link.
@@ -121,11 +120,11 @@ Partial Class InsAjaxRequest
             If DtMenu.Rows.Count > 0 Then
                 nsubmenuid = IIf(IsDBNull(DtMenu.Rows(0)("NSUBMENU_ID")), "", DtMenu.Rows(0)("NSUBMENU_ID"))
                 module1 = IIf(IsDBNull(DtMenu.Rows(0)("CMODULE")), "", DtMenu.Rows(0)("CMODULE"))
-                SubmenuId = IIf(IsDBNull(DtMenu.Rows(0)("NMAIN_MENU")), "", DtMenu.Rows(0)("NMAIN_MENU"))
-                NMainmenu = IIf(IsDBNull(DtMenu.Rows(0)("CMENU_URL")), "", DtMenu.Rows(0)("CMENU_URL"))
-                ' NMainmenu holds CMENU_URL and SubmenuId holds NMAIN_MENU, so the link is the
-                ' menu URL followed by the submenu id, main menu and module as query parameters.
-                url = NMainmenu & "&Nsubmenuid=" & nsubmenuid & "&Submenuid=" & SubmenuId & "&Module=" & module1
+                MainMenuId = IIf(IsDBNull(DtMenu.Rows(0)("NMAIN_MENU")), "", DtMenu.Rows(0)("NMAIN_MENU"))
+                MenuUrl = IIf(IsDBNull(DtMenu.Rows(0)("CMENU_URL")), "", DtMenu.Rows(0)("CMENU_URL"))
+                ' The link is the menu URL followed by the submenu id, main menu and module as
+                ' query parameters.
+                url = MenuUrl & "&Nsubmenuid=" & nsubmenuid & "&Submenuid=" & MainMenuId & "&Module=" & module1
             End If
 
             ' "Insprereq" renders only the detailed per-procedure list. Any other ppage renders
@@ -134,7 +133,7 @@ Partial Class InsAjaxRequest
                 If Insurance Is Nothing Then
                     Insurance = ""
                 End If
-                dsCdoc = insbll.GetProcedureRequests(mnthfromdate, servicestartdate, "ALL", "Insprereq", TPA, Insurance, Doctor, ptno, "ALL")
+                dsCdoc = insbll.GetProcedureRequests(mnthfromdate, mnthtodate, "ALL", "Insprereq", TPA, Insurance, Doctor, ptno, "ALL")
 
                 sb.AppendLine("<div id='DivDashBoardOP' class='' style='' >")
                 sb.AppendLine("   	<div id='DivRight1' class='Sidetab' style='display:none'   >Summary Information</div>")
@@ -196,8 +195,8 @@ Partial Class InsAjaxRequest
                             ' The three flags are declared inside the request loop, so marks from
                             ' one request never carry over into the next.
                             Dim openApp As Integer = 0
-                            Dim openrej As Integer = 0
-                            Dim openpd As Integer = 0
+                            Dim openPend As Integer = 0
+                            Dim openRej As Integer = 0
                             If IIf(IsDBNull(dsCdoc.Rows(i)("INC_CLOSE")), "", dsCdoc.Rows(i)("INC_CLOSE")) = "N" Then
                                 sb.AppendLine("<td style='width:5%;text-align:left;'> Not Sent </td>")
                             ElseIf IIf(IsDBNull(dsCdoc.Rows(i)("INC_CLOSE")), "", dsCdoc.Rows(i)("INC_CLOSE")) = "S" Then
@@ -207,51 +206,51 @@ Partial Class InsAjaxRequest
                                 ' alone gives Completed(F). N with R gives Partialy Rejected.
                                 ' Anything else, such as only N marks or no rows, falls back to
                                 ' Sent.
-                                doctorCharge = insbll.GetProcedureDetails(IIf(IsDBNull(dsCdoc.Rows(i)("INC_SLNO")), "", dsCdoc.Rows(i)("INC_SLNO")), "Y,N,R", "N")
-                                For p1 As Integer = 0 To doctorCharge.Rows.Count - 1
-                                    sMarkStatus = IIf(IsDBNull(doctorCharge.Rows(p1)("INS_MARK")), "", doctorCharge.Rows(p1)("INS_MARK").ToString())
+                                dtMarks = insbll.GetProcedureDetails(IIf(IsDBNull(dsCdoc.Rows(i)("INC_SLNO")), "", dsCdoc.Rows(i)("INC_SLNO")), "Y,N,R", "N")
+                                For m As Integer = 0 To dtMarks.Rows.Count - 1
+                                    sMarkStatus = IIf(IsDBNull(dtMarks.Rows(m)("INS_MARK")), "", dtMarks.Rows(m)("INS_MARK").ToString())
                                     If sMarkStatus = "Y" Then
                                         openApp = 1
                                     ElseIf sMarkStatus = "N" Then
-                                        openrej = 1
+                                        openPend = 1
                                     ElseIf sMarkStatus = "R" Then
-                                        openpd = 1
+                                        openRej = 1
                                     End If
                                 Next
-                                If (openApp = 1 And openrej = 1 And openpd = 1) Or (openApp = 1 And openrej = 1 And openpd = 0) Then
+                                If (openApp = 1 And openPend = 1 And openRej = 1) Or (openApp = 1 And openPend = 1 And openRej = 0) Then
                                     sb.AppendLine("<td style='width:5%;text-align:left;' title='Partialy Approved/Pending/Rejected'> Partialy Approved </td>")
-                                ElseIf (openApp = 1 And openrej = 0 And openpd = 1) Or (openApp = 0 And openrej = 0 And openpd = 1) Then
+                                ElseIf (openApp = 1 And openPend = 0 And openRej = 1) Or (openApp = 0 And openPend = 0 And openRej = 1) Then
                                     sb.AppendLine("<td style='width:5%;text-align:left;' title='Partially Approved&PartiallyRejected or fully Rejected'> Completed(R) </td>")
-                                ElseIf openApp = 1 And openrej = 0 And openpd = 0 Then
+                                ElseIf openApp = 1 And openPend = 0 And openRej = 0 Then
                                     sb.AppendLine("<td style='width:5%;text-align:left;' title='Fully Approved'> Completed(F) </td>")
-                                ElseIf openApp = 0 And openrej = 1 And openpd = 1 Then
+                                ElseIf openApp = 0 And openPend = 1 And openRej = 1 Then
                                     sb.AppendLine("<td style='width:5%;text-align:left;' title='Partialy Pending/Rejected'> Partialy Rejected </td>")
                                 Else
                                     sb.AppendLine("<td style='width:5%;text-align:left;' title='Sent'> Sent </td>")
                                 End If
                             ElseIf IIf(IsDBNull(dsCdoc.Rows(i)("INC_CLOSE")), "", dsCdoc.Rows(i)("INC_CLOSE")) = "Y" Then
-                                doctorCharge.Clear()
+                                dtMarks.Clear()
                                 ' The Y branch uses the same mark-to-label mapping as the S branch
                                 ' above, so the two must change together.
-                                doctorCharge = insbll.GetProcedureDetails(IIf(IsDBNull(dsCdoc.Rows(i)("INC_SLNO")), "", dsCdoc.Rows(i)("INC_SLNO")), "Y,N,R", "N")
+                                dtMarks = insbll.GetProcedureDetails(IIf(IsDBNull(dsCdoc.Rows(i)("INC_SLNO")), "", dsCdoc.Rows(i)("INC_SLNO")), "Y,N,R", "N")
 
-                                For p1 As Integer = 0 To doctorCharge.Rows.Count - 1
-                                    sMarkStatus = IIf(IsDBNull(doctorCharge.Rows(p1)("INS_MARK")), "", doctorCharge.Rows(p1)("INS_MARK").ToString())
+                                For m As Integer = 0 To dtMarks.Rows.Count - 1
+                                    sMarkStatus = IIf(IsDBNull(dtMarks.Rows(m)("INS_MARK")), "", dtMarks.Rows(m)("INS_MARK").ToString())
                                     If sMarkStatus = "Y" Then
                                         openApp = 1
                                     ElseIf sMarkStatus = "N" Then
-                                        openrej = 1
+                                        openPend = 1
                                     ElseIf sMarkStatus = "R" Then
-                                        openpd = 1
+                                        openRej = 1
                                     End If
                                 Next
-                                If (openApp = 1 And openrej = 1 And openpd = 1) Or (openApp = 1 And openrej = 1 And openpd = 0) Then
+                                If (openApp = 1 And openPend = 1 And openRej = 1) Or (openApp = 1 And openPend = 1 And openRej = 0) Then
                                     sb.AppendLine("<td style='width:5%;text-align:left;' title='Partialy Approved/Pending/Rejected'> Partialy Approved </td>")
-                                ElseIf (openApp = 1 And openrej = 0 And openpd = 1) Or (openApp = 0 And openrej = 0 And openpd = 1) Then
+                                ElseIf (openApp = 1 And openPend = 0 And openRej = 1) Or (openApp = 0 And openPend = 0 And openRej = 1) Then
                                     sb.AppendLine("<td style='width:5%;text-align:left;' title='Partially Approved&PartiallyRejected or fully Rejected'> Completed(R) </td>")
-                                ElseIf openApp = 1 And openrej = 0 And openpd = 0 Then
+                                ElseIf openApp = 1 And openPend = 0 And openRej = 0 Then
                                     sb.AppendLine("<td style='width:5%;text-align:left;' title='Fully Approved'> Completed(F) </td>")
-                                ElseIf openApp = 0 And openrej = 1 And openpd = 1 Then
+                                ElseIf openApp = 0 And openPend = 1 And openRej = 1 Then
                                     sb.AppendLine("<td style='width:5%;text-align:left;' title='Partialy Pending/Rejected'> Partialy Rejected </td>")
                                 Else
                                     sb.AppendLine("<td style='width:5%;text-align:left;' title='Sent'> Sent </td>")
@@ -311,7 +310,7 @@ Partial Class InsAjaxRequest
                                     Dim dsScan As DataTable
                                     ' The file lookup is limited to the same date range as the
                                     ' list.
-                                    dsScan = bllob.GetApproveFile_detl(dsCdoc.Rows(i)("inc_slno"), mnthfromdate, servicestartdate, "")
+                                    dsScan = bllob.GetApproveFile_detl(dsCdoc.Rows(i)("inc_slno"), mnthfromdate, mnthtodate, "")
 
                                     sb.AppendLine("<td style='width:5%;'>")
                                     If dsScan.Rows.Count > 0 Then
@@ -321,19 +320,19 @@ Partial Class InsAjaxRequest
                                                 ' missing key gives "PatientDocs/", an empty value
                                                 ' gives no segment, and "Files" gives
                                                 ' imageurl/Files/<PatientNo>/ProcedureRequest/<IDC_FILEPATH>.
-                                                Dim clnm As String = ConfigurationManager.AppSettings("PatientFileFolder")
+                                                Dim fileFolder As String = ConfigurationManager.AppSettings("PatientFileFolder")
 
-                                                If IsNothing(clnm) = True Then
-                                                    clnm = "PatientDocs/"
+                                                If IsNothing(fileFolder) = True Then
+                                                    fileFolder = "PatientDocs/"
                                                 Else
-                                                    If String.IsNullOrEmpty(clnm) = True Then
-                                                        clnm = ""
+                                                    If String.IsNullOrEmpty(fileFolder) = True Then
+                                                        fileFolder = ""
                                                     Else
-                                                        clnm = clnm & "/"
+                                                        fileFolder = fileFolder & "/"
                                                     End If
                                                 End If
 
-                                                sb.AppendLine("<a id='_a_claim' runat='server' href='" & HtmlText(imageurl & "/" & clnm & dsCdoc.Rows(i)("PatientNo") & "/ProcedureRequest/" & dsScan.Rows(k)("IDC_FILEPATH")) & "' target='_blank'><img src='../img/attach_grey.png' title='" & HtmlText(dsScan.Rows(k)("IDC_FILEPATH")) & "' style='width:20px'></a>")
+                                                sb.AppendLine("<a id='_a_claim' runat='server' href='" & HtmlText(imageurl & "/" & fileFolder & dsCdoc.Rows(i)("PatientNo") & "/ProcedureRequest/" & dsScan.Rows(k)("IDC_FILEPATH")) & "' target='_blank'><img src='../img/attach_grey.png' title='" & HtmlText(dsScan.Rows(k)("IDC_FILEPATH")) & "' style='width:20px'></a>")
 
                                             End If
 
@@ -358,7 +357,7 @@ Partial Class InsAjaxRequest
                 sb.AppendLine("</div>")
             Else
 
-                dsCdoc = insbll.GetProcedureRequests(mnthfromdate, servicestartdate, "P" & Status, "", TPA, Insurance, Doctor, ptno, "ALL")
+                dsCdoc = insbll.GetProcedureRequests(mnthfromdate, mnthtodate, "P" & Status, "", TPA, Insurance, Doctor, ptno, "ALL")
                 sb.AppendLine("<div id='DivDashBoardOP' class='LGShadow' >")
                 sb.AppendLine("   	<div id='DivRight1' class='Sidetab' style='display:none'   >Summary Information</div>")
                 ' These codes match the page_code values written in the summary block. NP, IP and
@@ -430,7 +429,7 @@ Partial Class InsAjaxRequest
                         If IsDBNull(drow("PATIENTPHOTO")) Then
                             sb.AppendLine("<img src='../img/nophoto.png' style='width:20px;' id='imgPatient'/>")
                         Else
-                            sb.AppendLine("<img src='" & HtmlText(obj.WebImagePath & "/PatientPhoto/" & IIf(IsDBNull(drow("PATIENTPHOTO")), "", drow("PATIENTPHOTO"))) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
+                            sb.AppendLine("<img src='" & HtmlText(hospSettings.WebImagePath & "/PatientPhoto/" & IIf(IsDBNull(drow("PATIENTPHOTO")), "", drow("PATIENTPHOTO"))) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
                         End If
                         ' Periods are stripped from SalDesc and a single ". " is added, so "Mr."
                         ' and "Mr" both print as "Mr. ".
@@ -485,7 +484,7 @@ Partial Class InsAjaxRequest
 
                         End If
                         sb.AppendLine("<td style='width:5px'></td>")
-                        Dim prioritystatus As String = ""
+                        Dim dataAttrs As String = ""
                         'status priority
                         If Not IsDBNull(drow("INS_PRIORITY")) Then
                             If IIf(IsDBNull(drow("INS_PRIORITY")), "", drow("INS_PRIORITY")) = "H" Then
@@ -499,11 +498,11 @@ Partial Class InsAjaxRequest
                             sb.AppendLine("<td style='width:5px'></td>")
                         End If
 
-                        prioritystatus = "data-ptno='" & HtmlText(IIf(IsDBNull(drow("PatientNo")), "", drow("PatientNo"))) & "' "
-                        prioritystatus = prioritystatus & "data-Slno='" & HtmlText(IIf(IsDBNull(drow("INC_SLNO")), "", drow("INC_SLNO"))) & "' "
-                        prioritystatus = prioritystatus & "data-screen='" & HtmlText(IIf(IsDBNull(drow("INC_CLOSE")), "", drow("INC_CLOSE"))) & "' "
-                        prioritystatus = prioritystatus & "data-tpa='" & HtmlText(IIf(IsDBNull(drow("TPA_NAME")), "", drow("TPA_NAME"))) & "' "
-                        sb.AppendLine("<td class='PLink' " & prioritystatus & " style='width:5px'></td>")
+                        dataAttrs = "data-ptno='" & HtmlText(IIf(IsDBNull(drow("PatientNo")), "", drow("PatientNo"))) & "' "
+                        dataAttrs = dataAttrs & "data-Slno='" & HtmlText(IIf(IsDBNull(drow("INC_SLNO")), "", drow("INC_SLNO"))) & "' "
+                        dataAttrs = dataAttrs & "data-screen='" & HtmlText(IIf(IsDBNull(drow("INC_CLOSE")), "", drow("INC_CLOSE"))) & "' "
+                        dataAttrs = dataAttrs & "data-tpa='" & HtmlText(IIf(IsDBNull(drow("TPA_NAME")), "", drow("TPA_NAME"))) & "' "
+                        sb.AppendLine("<td class='PLink' " & dataAttrs & " style='width:5px'></td>")
 
                         sb.AppendLine("<td>")
                         If IIf(IsDBNull(drow("INC_CLOSE")), "", drow("INC_CLOSE")) = "N" Then
@@ -583,7 +582,7 @@ Partial Class InsAjaxRequest
                         ' approved-files icon when apprfilepath is non-null. A row may show
                         ' either, both or neither.
                         sb.AppendLine("<td style='width:5px'>" & IIf(IsDBNull(drow("sfilepath")), "", "<img title='Claim Form Attached' src='../img/Attach.png' style='width:16px;' id='img_PatientAttachement' />") & "" & IIf(IsDBNull(drow("apprfilepath")), "", "  <img title='Approved Files' src='../img/attach_grey.png' style='width:16px;' id='img_PatientAttachement' />") & "</td>")
-                        prioritystatus = ""
+                        dataAttrs = ""
 
                         sb.AppendLine("</tr>")
                     Next
@@ -601,7 +600,7 @@ Partial Class InsAjaxRequest
 
                 ' The sent-list query runs even when FilterBy hides that table, because the
                 ' summary counts for S, Q, D, W and Y below are read from ds.
-                ds = insbll.GetProcedureRequests(mnthfromdate, servicestartdate, Status, "All", TPA, Insurance, Doctor, ptno, "S")
+                ds = insbll.GetProcedureRequests(mnthfromdate, mnthtodate, Status, "All", TPA, Insurance, Doctor, ptno, "S")
                 If FilterBy = "SP" Or FilterBy = "ALL" Or FilterBy = "QP" Or FilterBy = "DP" Or FilterBy = "YP" Or FilterBy = "WP" Then
 
                     sb.AppendLine("   <h1>Sent Procedure Request List <img id='btnMaxMinOpCompletedList' src='../img/Maximize16.png' class='NewButton' style='width:10px;height:10px;float:right;  margin-top: 7px;margin-right: 3px;' title='Maximize'></h1>")
@@ -663,7 +662,7 @@ Partial Class InsAjaxRequest
                         If IsDBNull(drow("PATIENTPHOTO")) Then
                             sb.AppendLine("<img src='../img/nophoto.png' style='width:20px;' id='imgPatient'/>")
                         Else
-                            sb.AppendLine("<img src='" & HtmlText(obj.WebImagePath & "/PatientPhoto/" & IIf(IsDBNull(drow("PATIENTPHOTO")), "", drow("PATIENTPHOTO"))) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
+                            sb.AppendLine("<img src='" & HtmlText(hospSettings.WebImagePath & "/PatientPhoto/" & IIf(IsDBNull(drow("PATIENTPHOTO")), "", drow("PATIENTPHOTO"))) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
                         End If
                         sb.AppendLine(HtmlText(drow("SalDesc").ToString().Replace(".", "")) & ". " & HtmlText(IIf(IsDBNull(drow("PatientName")), "", drow("PatientName"))))
                         Dim PType As Object = IIf(IsDBNull(drow("PType")), "", StrConv(drow("PType").ToString(), VbStrConv.ProperCase))
@@ -723,7 +722,7 @@ Partial Class InsAjaxRequest
                         End If
                         sb.AppendLine("<td style='width:5px'></td>")
                         'status priority
-                        Dim prioritystatus As String = ""
+                        Dim dataAttrs As String = ""
                         If Not IsDBNull(drow("INS_PRIORITY")) Then
                             If drow("INS_PRIORITY") = "H" Then
                                 sb.AppendLine("<td>" & "High" & "</td>")
@@ -737,11 +736,11 @@ Partial Class InsAjaxRequest
                         End If
                         ' These columns are passed without IsDBNull checks because HtmlText
                         ' already turns DBNull into "".
-                        prioritystatus = "data-ptno='" & HtmlText(drow("PatientNo")) & "' "
-                        prioritystatus = prioritystatus & "data-Slno='" & HtmlText(drow("INC_SLNO")) & "' "
-                        prioritystatus = prioritystatus & "data-screen='" & HtmlText(drow("INC_CLOSE")) & "' "
-                        prioritystatus = prioritystatus & "data-tpa='" & HtmlText(drow("TPA_NAME")) & "' "
-                        sb.AppendLine("<td class='PLink' " & prioritystatus & "style='width:5px'></td>")
+                        dataAttrs = "data-ptno='" & HtmlText(drow("PatientNo")) & "' "
+                        dataAttrs = dataAttrs & "data-Slno='" & HtmlText(drow("INC_SLNO")) & "' "
+                        dataAttrs = dataAttrs & "data-screen='" & HtmlText(drow("INC_CLOSE")) & "' "
+                        dataAttrs = dataAttrs & "data-tpa='" & HtmlText(drow("TPA_NAME")) & "' "
+                        sb.AppendLine("<td class='PLink' " & dataAttrs & "style='width:5px'></td>")
                         Dim APPROVED As Integer = 0
                         Dim REJECTED As Integer = 0
                         Dim PENDING As Integer = 0
