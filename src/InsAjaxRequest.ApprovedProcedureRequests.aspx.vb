@@ -19,7 +19,7 @@ Partial Public Class InsAjaxRequest
         Dim aptBLL As New AppointmentBLL
         Dim docDt As New DataTable
         Dim SBHTML As New Text.StringBuilder
-        Dim ProgDate As Date
+        Dim FromDt As Date
         Dim ToDt As Date
         Dim setbll As New SettingsBLL
         Dim hospitalSettings As New HospitalSettingsDto
@@ -32,24 +32,24 @@ Partial Public Class InsAjaxRequest
 
             ' An empty or unparsable from date (expected as dd/MM/yyyy) means today.
             If fromDate = "" Then
-                ProgDate = Date.Today
+                FromDt = Date.Today
 
             Else
-                If gen.ConvertToDate(fromDate, ProgDate, "dd/MM/yyyy") = False Then
-                    ProgDate = Date.Today
+                If gen.ConvertToDate(fromDate, FromDt, "dd/MM/yyyy") = False Then
+                    FromDt = Date.Today
                 End If
             End If
             ' The to date falls back to the resolved from date, not to today. So the from date
             ' must be settled first, and a lone from date gives a one-day range.
             If todate = "" Then
-                ToDt = ProgDate
+                ToDt = FromDt
             Else
                 If gen.ConvertToDate(todate, ToDt, "dd/MM/yyyy") = False Then
-                    ToDt = ProgDate
+                    ToDt = FromDt
                 End If
             End If
             ' The status filters are fixed here, so only completed requests are listed.
-            dt = insBLL.GetProcedureRequests(ProgDate, ToDt, "Completed", "Comp", "", "", "", "", "ALL")
+            dt = insBLL.GetProcedureRequests(FromDt, ToDt, "Completed", "Comp", "", "", "", "", "ALL")
             SBHTML.AppendLine("<div id='DivDashBoardOP' class='LGBorder' style='height: 470px;width:100%;margin: 0px;box-sizing:border-box'>")
             SBHTML.AppendLine("   <h1 style='margin:1px;'>Completed Procedure Request List</h1>")
             SBHTML.AppendLine("   	<div id='DivOutPatListPending' style='height:430px;overflow:hidden;   width:100%;padding-top:0%' >")
@@ -123,7 +123,7 @@ Partial Public Class InsAjaxRequest
                 Else
                     SBHTML.AppendLine("<td></td>")
                 End If
-                Dim onClickStr As String = ""
+                Dim dataAttrs As String = ""
                 ' Only H and L map to a label. Any other or null priority gives an empty cell.
                 If Not IsDBNull(dr("INS_PRIORITY")) Then
                     If (dr("INS_PRIORITY") = "H") Then
@@ -140,12 +140,12 @@ Partial Public Class InsAjaxRequest
 
                 ' Row keys go into single-quoted data attributes on the hidden PLink cell, so each
                 ' value is HTML-encoded first.
-                onClickStr = "data-ptno='" & Server.HtmlEncode(dr("PatientNo").ToString()) & "' "
-                onClickStr = onClickStr & "data-Slno='" & Server.HtmlEncode(dr("INC_SLNO").ToString()) & "' "
-                onClickStr = onClickStr & "data-screen='" & Server.HtmlEncode(dr("INC_CLOSE").ToString()) & "' "
-                SBHTML.AppendLine("<td class='PLink' " & onClickStr & " style='width:5px;display:none'></td>")
+                dataAttrs = "data-ptno='" & Server.HtmlEncode(dr("PatientNo").ToString()) & "' "
+                dataAttrs = dataAttrs & "data-Slno='" & Server.HtmlEncode(dr("INC_SLNO").ToString()) & "' "
+                dataAttrs = dataAttrs & "data-screen='" & Server.HtmlEncode(dr("INC_CLOSE").ToString()) & "' "
+                SBHTML.AppendLine("<td class='PLink' " & dataAttrs & " style='width:5px;display:none'></td>")
 
-                onClickStr = ""
+                dataAttrs = ""
                 SBHTML.AppendLine("</tr>")
             Next
             If slno = 0 Then

@@ -39,11 +39,11 @@ Partial Public Class InsAjaxRequest
         Dim Strfilling As New System.Text.StringBuilder
         Dim incrNumber As Integer
         Dim sAge As String
-        Dim class_gen As String = ""
+        Dim dataAttrs As String = ""
         incrNumber = 0
 
         Dim ObjSett As New SettingsBLL
-        Dim obj As HospitalSettingsDto = ObjSett.GetHospitalSettings()
+        Dim hospSettings As HospitalSettingsDto = ObjSett.GetHospitalSettings()
         Dim objRef As New ReferenceBLL
         Dim objinvt As New InvestigationBLL
         Dim ObjDoc As New DoctorBLL
@@ -239,7 +239,7 @@ Partial Public Class InsAjaxRequest
                         If IsDBNull(dr("PATIENTPHOTO")) Then
                             Strfilling.AppendLine("<img src='../img/nophoto.png' style='width:20px;' id='imgPatient'/>")
                         Else
-                            Strfilling.AppendLine("<img src='" & obj.WebImagePath & "/PatientPhoto/" & HtmlText(IIf(IsDBNull(dr("PATIENTPHOTO")), "", dr("PATIENTPHOTO"))) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
+                            Strfilling.AppendLine("<img src='" & hospSettings.WebImagePath & "/PatientPhoto/" & HtmlText(IIf(IsDBNull(dr("PATIENTPHOTO")), "", dr("PATIENTPHOTO"))) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
                         End If
 
                         ' Any dots in the salutation are removed before ". " is appended, so "Mr."
@@ -284,7 +284,7 @@ Partial Public Class InsAjaxRequest
                         Else : Strfilling.AppendLine("<td></td>")
                         End If
                         Strfilling.AppendLine("<td style='width:5px'></td>")
-                        class_gen = ""
+                        dataAttrs = ""
                         ' Only "H" and "L" have labels. Any other priority value, or DBNull, gives
                         ' an empty cell so the column count is kept.
                         If Not IsDBNull(dr("INS_PRIORITY")) Then
@@ -300,11 +300,11 @@ Partial Public Class InsAjaxRequest
                         ' These attributes carry the patient number, request serial and status
                         ' code for client-side handling of the row. HtmlText encodes single
                         ' quotes, so a value cannot break out of the quoted attribute.
-                        class_gen = "data-ptno='" & HtmlText(IIf(IsDBNull(dr("PatientNo")), "", dr("PatientNo"))) & "' "
-                        class_gen = class_gen + "data-Slno='" & HtmlText(IIf(IsDBNull(dr("INC_SLNO")), "", dr("INC_SLNO"))) & "' "
-                        class_gen = class_gen + "data-screen='" & HtmlText(IIf(IsDBNull(dr("INC_CLOSE")), "", dr("INC_CLOSE"))) & "' "
+                        dataAttrs = "data-ptno='" & HtmlText(IIf(IsDBNull(dr("PatientNo")), "", dr("PatientNo"))) & "' "
+                        dataAttrs = dataAttrs + "data-Slno='" & HtmlText(IIf(IsDBNull(dr("INC_SLNO")), "", dr("INC_SLNO"))) & "' "
+                        dataAttrs = dataAttrs + "data-screen='" & HtmlText(IIf(IsDBNull(dr("INC_CLOSE")), "", dr("INC_CLOSE"))) & "' "
 
-                        Strfilling.AppendLine("<td class='PLink' " & class_gen & " style='width:5px'></td>")
+                        Strfilling.AppendLine("<td class='PLink' " & dataAttrs & " style='width:5px'></td>")
                         ' Each INC_CLOSE code maps to one status badge. A code not listed here
                         ' writes no cell for the row.
                         If IIf(IsDBNull(dr("INC_CLOSE")), "", dr("INC_CLOSE")) = "N" Then
@@ -395,7 +395,7 @@ Partial Public Class InsAjaxRequest
                         If IsDBNull(dr("PATIENTPHOTO")) Then
                             Strfilling.AppendLine("<img src='../img/nophoto.png' style='width:20px;' id='imgPatient'/>")
                         Else
-                            Strfilling.AppendLine("<img src='" & obj.WebImagePath & "/PatientPhoto/" & HtmlText(IIf(IsDBNull(dr("PATIENTPHOTO")), "", dr("PATIENTPHOTO"))) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
+                            Strfilling.AppendLine("<img src='" & hospSettings.WebImagePath & "/PatientPhoto/" & HtmlText(IIf(IsDBNull(dr("PATIENTPHOTO")), "", dr("PATIENTPHOTO"))) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
                         End If
                         Strfilling.AppendLine(HtmlText(dr("SalDesc").ToString.Replace(".", "")) & ". " & HtmlText(IIf(IsDBNull(dr("PatientName")), "", dr("PatientName"))) & "</td>")
                         Strfilling.AppendLine("<td style='width:5px'></td>")
@@ -446,7 +446,7 @@ Partial Public Class InsAjaxRequest
                             Strfilling.AppendLine("<td style='width:5px'></td>")
                         End If
                         Strfilling.AppendLine("<td style='width:5px'></td>")
-                        class_gen = ""
+                        dataAttrs = ""
                         If Not IsDBNull(dr("INS_PRIORITY")) Then
                             If dr("INS_PRIORITY") = "H" Then
                                 Strfilling.AppendLine("<td>High</td>")
@@ -459,11 +459,11 @@ Partial Public Class InsAjaxRequest
                         ' HtmlText turns DBNull into an empty string through Convert.ToString, so
                         ' these values are used without the IIf guard found in the pending
                         ' section.
-                        class_gen = "data-ptno='" & HtmlText(dr("PatientNo")) & "' "
-                        class_gen = class_gen + "data-Slno='" & HtmlText(dr("INC_SLNO")) & "' "
-                        class_gen = class_gen + "data-screen='" & HtmlText(dr("INC_CLOSE")) & "' "
+                        dataAttrs = "data-ptno='" & HtmlText(dr("PatientNo")) & "' "
+                        dataAttrs = dataAttrs + "data-Slno='" & HtmlText(dr("INC_SLNO")) & "' "
+                        dataAttrs = dataAttrs + "data-screen='" & HtmlText(dr("INC_CLOSE")) & "' "
 
-                        Strfilling.AppendLine("<td class='PLink' " & class_gen & "style='width:5px'></td>")
+                        Strfilling.AppendLine("<td class='PLink' " & dataAttrs & "style='width:5px'></td>")
                         If dr("INC_CLOSE") = "N" Then
                             Strfilling.AppendLine("<td><div title='Pending' class='Completed RowLegend'>Pending</div></td>")
                         ElseIf dr("INC_CLOSE") = "S" Then
