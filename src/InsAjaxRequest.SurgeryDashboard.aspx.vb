@@ -26,19 +26,19 @@ Partial Public Class InsAjaxRequest
         Dim objSetting As SettingsBLL = New SettingsBLL
         Dim objHosSetting As New HospitalSettingsDto
         Dim FromDt, ToDt As DateTime
-        Dim InsSettingsB = New InsuranceBLL
+        Dim objInsBLL = New InsuranceBLL
         Dim objRef As New ReferenceBLL
         Dim objOP As OutPatientBLL = New OutPatientBLL
         Dim objAppt As AppointmentBLL = New AppointmentBLL
-        Dim objInsB As InvestigationBLL
+        Dim objInvB As InvestigationBLL
         Dim objDoc As DoctorBLL
         Dim dtList As DataTable = New DataTable
         Dim objmenu As MenuBLL
         Dim sb As StringBuilder = New StringBuilder
-        objInsB = New InvestigationBLL
+        objInvB = New InvestigationBLL
         objDoc = New DoctorBLL
         objmenu = New MenuBLL
-        Dim strGender As String
+        Dim strAge As String
         Dim dtPenSrgRequeset As Data.DataTable
         Dim AllRequest As DataTable
         Dim strout As String = ""
@@ -81,7 +81,7 @@ Partial Public Class InsAjaxRequest
             ' The pending list passes the status prefixed with "P", so the default "All" is sent
             ' as "PAll". The full list at the second query passes Status unchanged. Both queries
             ' share the same TPA, insurer and date filters.
-            dtPenSrgRequeset = InsSettingsB.GetSurgeryRequests("P" & Status, "", TPA, Insurance, "", FromDt, ToDt, "", "")
+            dtPenSrgRequeset = objInsBLL.GetSurgeryRequests("P" & Status, "", TPA, Insurance, "", FromDt, ToDt, "", "")
 
             '_________________________PENDING REQUEST_______________________________________
 
@@ -141,17 +141,17 @@ Partial Public Class InsAjaxRequest
                     ' and "Mr." render as "Mr. ".
                     sb.AppendLine(HtmlText(dr("SalDesc").ToString.Replace(".", "")) & ". " & HtmlText(dr("PatientName")) & "</td>")
                     sb.AppendLine("<td style='width:5px'></td>")
-                    strGender = ""
+                    strAge = ""
                     ' Zero or null age parts are skipped. For example, 2 years, 0 months and 5
                     ' days gives "2Y 5D".
                     If Not IsDBNull(dr("YearAge")) Then
-                        If dr("YearAge") > 0 Then strGender = "<span style='color:orangered;'>" & dr("YearAge") & "</span>" & "Y "
+                        If dr("YearAge") > 0 Then strAge = "<span style='color:orangered;'>" & dr("YearAge") & "</span>" & "Y "
                     End If
                     If Not IsDBNull(dr("MonthAge")) Then
-                        If dr("MonthAge") > 0 Then strGender = strGender & "<span style='color:orangered;'>" & dr("MonthAge") & "</span>" & "M "
+                        If dr("MonthAge") > 0 Then strAge = strAge & "<span style='color:orangered;'>" & dr("MonthAge") & "</span>" & "M "
                     End If
                     If Not IsDBNull(dr("DayAge")) Then
-                        If dr("DayAge") > 0 Then strGender = strGender & "<span style='color:orangered;'>" & dr("DayAge") & "</span>" & "D"
+                        If dr("DayAge") > 0 Then strAge = strAge & "<span style='color:orangered;'>" & dr("DayAge") & "</span>" & "D"
                     End If
 
                     If Not IsDBNull(dr("SRC_DESC")) Then
@@ -170,25 +170,25 @@ Partial Public Class InsAjaxRequest
                     End If
                     sb.AppendLine("<td style='width:5px'></td>")
                     If Not IsDBNull(dr("TPA_NAME")) Then
-                        Dim Sal2 As String = StrConv(dr("TPA_NAME"), VbStrConv.ProperCase).ToString
+                        Dim TpaName As String = StrConv(dr("TPA_NAME"), VbStrConv.ProperCase)
                         ' The TPA name is cut at 5 characters, with the full name in the tooltip.
-                        If Sal2.Length > 5 Then
-                            sb.AppendLine("<td title='" & HtmlText(StrConv(dr("TPA_NAME"), VbStrConv.ProperCase)) & "'>" & HtmlText(Sal2.Substring(0, 5)) & "...</td>")
+                        If TpaName.Length > 5 Then
+                            sb.AppendLine("<td title='" & HtmlText(StrConv(dr("TPA_NAME"), VbStrConv.ProperCase)) & "'>" & HtmlText(TpaName.Substring(0, 5)) & "...</td>")
                         Else
-                            sb.AppendLine("<td title='" & HtmlText(Sal2) & "'>" & HtmlText(Sal2) & "</td>")
+                            sb.AppendLine("<td title='" & HtmlText(TpaName) & "'>" & HtmlText(TpaName) & "</td>")
                         End If
                     Else
                         sb.AppendLine("<td style='width:5px'></td>")
                     End If
                     sb.AppendLine("<td style='width:5px'></td>")
                     If Not IsDBNull(dr("INC_DESC")) Then
-                        Dim symp As String = StrConv(dr("INC_DESC"), VbStrConv.ProperCase).ToString
+                        Dim InsuranceName As String = StrConv(dr("INC_DESC"), VbStrConv.ProperCase)
                         ' The insurer name is cut at 8 characters, with the full name in the
                         ' tooltip.
-                        If symp.Length > 8 Then
-                            sb.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(StrConv(dr("INC_DESC"), VbStrConv.ProperCase)) & "'>" & HtmlText(symp.Substring(0, 8)) & "...</td>")
+                        If InsuranceName.Length > 8 Then
+                            sb.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(StrConv(dr("INC_DESC"), VbStrConv.ProperCase)) & "'>" & HtmlText(InsuranceName.Substring(0, 8)) & "...</td>")
                         Else
-                            sb.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(symp) & "'>" & HtmlText(symp) & "</td>")
+                            sb.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(InsuranceName) & "'>" & HtmlText(InsuranceName) & "</td>")
                         End If
                     Else
                         sb.AppendLine("<td style='width:5px'></td>")
@@ -260,7 +260,7 @@ Partial Public Class InsAjaxRequest
                 sb.AppendLine("    </div>")
             End If
             ' This query runs whatever FilterBy is, even when its section is not rendered.
-            AllRequest = InsSettingsB.GetSurgeryRequests(Status, "", TPA, Insurance, "", FromDt, ToDt, "", "")
+            AllRequest = objInsBLL.GetSurgeryRequests(Status, "", TPA, Insurance, "", FromDt, ToDt, "", "")
 
 
             If FilterBy = "ALL" Or FilterBy = "SS" Or FilterBy = "AS" Or FilterBy = "RS" Or FilterBy = "QS" Or FilterBy = "DS" Or FilterBy = "WS" Then
@@ -306,18 +306,18 @@ Partial Public Class InsAjaxRequest
                     End If
                     sb.AppendLine(HtmlText(dr2("SalDesc").ToString.Replace(".", "")) & ". " & HtmlText(dr2("PatientName")) & "</td>")
                     sb.AppendLine("<td style='width:5px'></td>")
-                    strGender = ""
+                    strAge = ""
                     If Not IsDBNull(dr2("YearAge")) Then
-                        If dr2("YearAge") > 0 Then strGender = "<span style='color:orangered;'>" & dr2("YearAge") & "</span>" & "Y "
+                        If dr2("YearAge") > 0 Then strAge = "<span style='color:orangered;'>" & dr2("YearAge") & "</span>" & "Y "
                     End If
                     If Not IsDBNull(dr2("MonthAge")) Then
-                        If dr2("MonthAge") > 0 Then strGender = strGender & "<span style='color:orangered;'>" & dr2("MonthAge") & "</span>" & "M "
+                        If dr2("MonthAge") > 0 Then strAge = strAge & "<span style='color:orangered;'>" & dr2("MonthAge") & "</span>" & "M "
                     End If
                     If Not IsDBNull(dr2("DayAge")) Then
-                        If dr2("DayAge") > 0 Then strGender = strGender & "<span style='color:orangered;'>" & dr2("DayAge") & "</span>" & "D"
+                        If dr2("DayAge") > 0 Then strAge = strAge & "<span style='color:orangered;'>" & dr2("DayAge") & "</span>" & "D"
                     End If
                     ' The age parts are followed by " / " and whatever GetGender returns for Sex.
-                    sb.AppendLine("<td>" & strGender & " / " & GetGender("" & dr2("Sex")) & "</td>")
+                    sb.AppendLine("<td>" & strAge & " / " & GetGender("" & dr2("Sex")) & "</td>")
 
                     sb.AppendLine("<td style='width:5px'></td>")
                     If Not IsDBNull(dr2("SRC_DESC")) Then

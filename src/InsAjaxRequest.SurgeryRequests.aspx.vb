@@ -40,7 +40,7 @@ Partial Public Class InsAjaxRequest
 
             Dim MainPagePath As String
             Dim MainPageDetails As DataTable
-            Dim selfaddr As String
+            Dim dataAttrs As String
             Dim PendingTable As DataTable
             Dim PeriodTable As DataTable
             Dim PeriodRange As String
@@ -48,7 +48,6 @@ Partial Public Class InsAjaxRequest
             Dim PrevDate As Date
 
             PendingTable = New DataTable
-            Dim PatientNumber As String = ""
 
             If fromDate = "" Then
                 FromDt = DateTime.Today
@@ -91,8 +90,7 @@ Partial Public Class InsAjaxRequest
             Common.ConvertToDate(fromDate, FromDt, "dd/MM/yyyy")
             Common.ConvertToDate(todate, ToDt, "dd/MM/yyyy")
 
-            PatientNumber = PatBll.PatientNumberConvert(ptno)
-            ptno = PatientNumber
+            ptno = PatBll.PatientNumberConvert(ptno)
 
             ' The converted number is checked here, not the raw ptno. Nothing, or a zero-filled
             ' result of 10 or 8 characters, clears the patient filter, so both queries receive an
@@ -275,15 +273,15 @@ Partial Public Class InsAjaxRequest
                     End If
                     ' The row's patient number, TB_SLNO and status are written as attributes on
                     ' the PLink cell. Surgery-Reqtype is added only when reqtype is not null.
-                    selfaddr = ""
-                    selfaddr = "data-ptno='" & HtmlText(dr("PatientNo")) & "' "
+                    dataAttrs = ""
+                    dataAttrs = "data-ptno='" & HtmlText(dr("PatientNo")) & "' "
 
-                    selfaddr = selfaddr + "data-Slno='" & HtmlText(dr("TB_SLNO")) & "' "
-                    selfaddr = selfaddr + "data-screen='" & HtmlText(dr("INS_STATUS")) & "' "
+                    dataAttrs = dataAttrs + "data-Slno='" & HtmlText(dr("TB_SLNO")) & "' "
+                    dataAttrs = dataAttrs + "data-screen='" & HtmlText(dr("INS_STATUS")) & "' "
                     If Not IsDBNull(dr("reqtype")) Then
-                        selfaddr = selfaddr + "Surgery-Reqtype='" & HtmlText(dr("reqtype")) & "' "
+                        dataAttrs = dataAttrs + "Surgery-Reqtype='" & HtmlText(dr("reqtype")) & "' "
                     End If
-                    Sb.AppendLine("<td class='PLink' " & selfaddr & " style='width:5px'></td>")
+                    Sb.AppendLine("<td class='PLink' " & dataAttrs & " style='width:5px'></td>")
 
                     ' Each known status letter writes one badge cell. Any other letter writes no
                     ' cell here, so the remaining cells of that row sit one column to the left.
@@ -365,19 +363,19 @@ Partial Public Class InsAjaxRequest
                     Sb.AppendLine("<td style='width:5px'><img title='View Patient Record' src='../img/view.png' style='width:20px;' id='img_PatientRecord' data-url='" & MainPagePath & "&Access=S&SearchBy=patient id&SearchValue=" & HtmlText(dr("PatientNo")) & "'/></td>")
 
                     Dim InsuranceBLL2 = New InsuranceBLL
-                    Dim table2 As DataTable
-                    table2 = InsuranceBLL2.Getweblink()
+                    Dim dtWebLink As DataTable
+                    dtWebLink = InsuranceBLL2.Getweblink()
 
                     ' Getweblink runs once for every row. If its first cell is null, this throws.
                     ' The HTML is only written at the end, so the Catch below then drops the whole
                     ' dashboard, not just this row. An empty result table also throws here, at
                     ' Rows(0).
-                    If (IsDBNull(table2.Rows(0)(0))) Then
+                    If (IsDBNull(dtWebLink.Rows(0)(0))) Then
                         Throw New System.Exception("Field HOC_WEB_IMAGEPATH in hospital table is empty")
                     End If
 
 
-                    Dim imagePath = table2.Rows(0)(0).ToString()
+                    Dim imagePath = dtWebLink.Rows(0)(0).ToString()
 
 
                     ' The claim-form icon appears when sfilepath is not null, and the
@@ -525,15 +523,15 @@ Partial Public Class InsAjaxRequest
                     Else
                         Sb.AppendLine("<td  style='width:5px'></td>")
                     End If
-                    selfaddr = ""
-                    selfaddr = "data-ptno='" & HtmlText(dr("PatientNo")) & "' "
+                    dataAttrs = ""
+                    dataAttrs = "data-ptno='" & HtmlText(dr("PatientNo")) & "' "
 
-                    selfaddr = selfaddr + "data-Slno='" & HtmlText(dr("TB_SLNO")) & "' "
-                    selfaddr = selfaddr + "data-screen='" & HtmlText(dr("INS_STATUS")) & "' "
+                    dataAttrs = dataAttrs + "data-Slno='" & HtmlText(dr("TB_SLNO")) & "' "
+                    dataAttrs = dataAttrs + "data-screen='" & HtmlText(dr("INS_STATUS")) & "' "
                     If Not IsDBNull(dr("reqtype")) Then
-                        selfaddr = selfaddr + "Surgery-Reqtype='" & HtmlText(dr("reqtype")) & "' "
+                        dataAttrs = dataAttrs + "Surgery-Reqtype='" & HtmlText(dr("reqtype")) & "' "
                     End If
-                    Sb.AppendLine("<td class='PLink' " & selfaddr & " style='width:5px'></td>")
+                    Sb.AppendLine("<td class='PLink' " & dataAttrs & " style='width:5px'></td>")
 
                     If dr("INS_STATUS") = "P" Then
                         Sb.AppendLine("<td><div class='Completed RowLegend'>Pending</div></td>")
@@ -612,15 +610,15 @@ Partial Public Class InsAjaxRequest
                     Sb.AppendLine("<td style='width:5px'><img title='View Patient Record' src='../img/view.png' style='width:20px;' id='img_SentPatientRecord' data-url='" & MainPagePath & "&Access=S&SearchBy=patient id&SearchValue=" & HtmlText(dr("PatientNo")) & "'/></td>")
 
                     Dim InsuranceBLL2 = New InsuranceBLL
-                    Dim table2 As DataTable
-                    table2 = InsuranceBLL2.Getweblink()
+                    Dim dtWebLink As DataTable
+                    dtWebLink = InsuranceBLL2.Getweblink()
 
-                    If (IsDBNull(table2.Rows(0)(0))) Then
+                    If (IsDBNull(dtWebLink.Rows(0)(0))) Then
                         Throw New System.Exception("Field HOC_WEB_IMAGEPATH in hospital table is empty")
                     End If
 
 
-                    Dim imagePath = table2.Rows(0)(0).ToString()
+                    Dim imagePath = dtWebLink.Rows(0)(0).ToString()
 
                     Sb.AppendLine("<td style='width:5px'>" & IIf(IsDBNull(dr("sfilepath")), "", "<img title='Claim Form Attached' src='../img/Attach.png' style='width:16px;' id='img_SentPatientAttachement' />") & "" & IIf(IsDBNull(dr("apprfilepath")), "", "  <img title='Approved Files' src='../img/attach_grey.png' style='width:16px;' id='img_PatientAttachement' />") & "</td>")
 
@@ -735,11 +733,8 @@ Partial Public Class InsAjaxRequest
 
             ' The total is the sum of the nine counts above. Rows whose status is none of those
             ' letters are not included.
-            Dim Totalcount As Integer
-            Totalcount = countforall
-
             Sb.AppendLine("     <div class='SummaryMain'>                                        ")
-            Sb.AppendLine("     	<div class='SummaryCount' page_code='TS'>" & Totalcount & "</div>")
+            Sb.AppendLine("     	<div class='SummaryCount' page_code='TS'>" & countforall & "</div>")
             Sb.AppendLine("         <div class='SummaryNote' page_code='TS'><b class='DocName'>Total Requests</b></div>  ")
             Sb.AppendLine("     </div>")
 

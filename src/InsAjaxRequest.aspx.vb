@@ -356,27 +356,27 @@ Partial Public Class InsAjaxRequest
             ' bars.
             StrBuild.AppendLine("<chart caption='Procedure Request' xAxisName='Status' ")
             StrBuild.AppendLine(" yAxisName='No.of Procedure Request' labelDisplay='Rotate' slantLabels='1'  >")
-            Dim EMRRows() As DataRow, InsRows() As DataRow, EBillRows() As DataRow
+            Dim PendingRows() As DataRow, SentRows() As DataRow, CompletedRows() As DataRow
             ' Requests are counted by INC_CLOSE: N for pending, S for sent, Y for completed. Rows
             ' with any other value are counted in no bar.
-            EMRRows = _ProcedureRequestDt.Select("INC_CLOSE='N'")
+            PendingRows = _ProcedureRequestDt.Select("INC_CLOSE='N'")
             ' A set element is written even when the count is zero, so the chart always has three
             ' bars in the same order. For example, 4 N rows, no S rows and 2 Y rows give 4, 0 and
             ' 2.
-            If EMRRows.Length > 0 Then
-                StrBuild.AppendLine("<set label='Pending' value='" & EMRRows.Length & "' link='http://fusioncharts.com' />")
+            If PendingRows.Length > 0 Then
+                StrBuild.AppendLine("<set label='Pending' value='" & PendingRows.Length & "' link='http://fusioncharts.com' />")
             Else
                 StrBuild.AppendLine("<set label='Pending' value='0' link='http://fusioncharts.com' />")
             End If
-            InsRows = _ProcedureRequestDt.Select("INC_CLOSE='S'")
-            If InsRows.Length > 0 Then
-                StrBuild.AppendLine("<set label='Sent' value='" & InsRows.Length & "' link='http://fusioncharts.com' />")
+            SentRows = _ProcedureRequestDt.Select("INC_CLOSE='S'")
+            If SentRows.Length > 0 Then
+                StrBuild.AppendLine("<set label='Sent' value='" & SentRows.Length & "' link='http://fusioncharts.com' />")
             Else
                 StrBuild.AppendLine("<set label='Sent' value='0' link='http://fusioncharts.com' />")
             End If
-            EBillRows = _ProcedureRequestDt.Select("INC_CLOSE='Y'")
-            If EBillRows.Length > 0 Then
-                StrBuild.AppendLine("<set label='Completed' value='" & EBillRows.Length & "' link='http://fusioncharts.com' />")
+            CompletedRows = _ProcedureRequestDt.Select("INC_CLOSE='Y'")
+            If CompletedRows.Length > 0 Then
+                StrBuild.AppendLine("<set label='Completed' value='" & CompletedRows.Length & "' link='http://fusioncharts.com' />")
             Else
                 StrBuild.AppendLine("<set label='Completed' value='0' link='http://fusioncharts.com' />")
             End If
