@@ -29,7 +29,7 @@ Partial Public Class InsAjaxRequest
         Dim objdocBLL As DoctorBLL
         Dim StrBuil As New StringBuilder
         Dim objSetBll As SettingsBLL
-        Dim TodayDate As Date
+        Dim FromDateValue As Date
         Dim ToDateValue As Date
         Dim i As Integer = 0
         Dim strAge As String
@@ -42,25 +42,25 @@ Partial Public Class InsAjaxRequest
         objdocBLL = New DoctorBLL
         Try
             Dim drItem As DataRow
-            Dim tblOrderList As New DataTable
+            Dim dtReqList As New DataTable
 
             ' An empty or unparseable FromDate falls back to today, so the page always has a start
             ' date.
             If (FromDate = "") Then
-                TodayDate = Date.Today
-            ElseIf Not (objGen.ConvertToDate(FromDate, TodayDate, "dd/MM/yyyy")) Then
-                TodayDate = Date.Today
+                FromDateValue = Date.Today
+            ElseIf Not (objGen.ConvertToDate(FromDate, FromDateValue, "dd/MM/yyyy")) Then
+                FromDateValue = Date.Today
             End If
             ' An empty or unparseable ToDate falls back to the resolved start date. A single valid
             ' FromDate therefore yields a one-day range.
             If (ToDate = "") Then
-                ToDateValue = TodayDate
+                ToDateValue = FromDateValue
             ElseIf Not (objGen.ConvertToDate(ToDate, ToDateValue, "dd/MM/yyyy")) Then
-                ToDateValue = TodayDate
+                ToDateValue = FromDateValue
             End If
             ' The pending list is asked for with "P" put before the status, so the default "All"
             ' is sent as "PAll". The general list below passes Status unchanged.
-            tblOrderList = objInsBLL.GetInsurancePreRequestList(TodayDate, ToDateValue, "P" & Status, "")
+            dtReqList = objInsBLL.GetInsurancePreRequestList(FromDateValue, ToDateValue, "P" & Status, "")
             StrBuil.AppendLine("<div id='DivDashBoardOP' style='width:100%;margin-top: -2%' class='LGShadow' >")
             StrBuil.AppendLine("   	<div id='DivRight1' class='Sidetab' style='display:none'   >Summary Information</div>")
             ' The pending table is built only for these four filter codes. "ALL" also builds the
@@ -100,8 +100,7 @@ Partial Public Class InsAjaxRequest
                 ' empty FilterBy makes Substring throw, which lands in the Catch, and no HTML is
                 ' written. The filter letter is the first character of the code: "NPRE" keeps
                 ' PreReqStatus 'N', "IPRE" keeps 'I'.
-                For Each _drItem In IIf(FilterBy = "ALL", tblOrderList.Rows, tblOrderList.Select("PreReqStatus='" & FilterBy.Substring(0, 1) & "'"))
-                    drItem = _drItem
+                For Each drItem In IIf(FilterBy = "ALL", dtReqList.Rows, dtReqList.Select("PreReqStatus='" & FilterBy.Substring(0, 1) & "'"))
                     ' i is both the serial-number column and the row count that decides whether
                     ' the empty-table row is added.
                     i = i + 1
@@ -220,7 +219,7 @@ Partial Public Class InsAjaxRequest
             End If
             ' The list is fetched again for the general table. The pending result above is
             ' replaced, not reused.
-            tblOrderList = objInsBLL.GetInsurancePreRequestList(TodayDate, ToDateValue, Status, "")
+            dtReqList = objInsBLL.GetInsurancePreRequestList(FromDateValue, ToDateValue, Status, "")
             ' The general table is built for "ALL" and for these six status filters. Each one
             ' filters on its first letter, so "WEQS" keeps 'W'.
             If FilterBy = "ALL" Or FilterBy = "APRE" Or FilterBy = "SPRE" Or FilterBy = "RPRE" _
@@ -263,8 +262,7 @@ Partial Public Class InsAjaxRequest
                 Dim INSSTR As String
                 ' Same selection as the pending table: all rows for "ALL", otherwise only rows
                 ' whose PreReqStatus equals the filter's first letter.
-                For Each _drItem In IIf(FilterBy = "ALL", tblOrderList.Rows, tblOrderList.Select("PreReqStatus='" & FilterBy.Substring(0, 1) & "'"))
-                    drItem = _drItem
+                For Each drItem In IIf(FilterBy = "ALL", dtReqList.Rows, dtReqList.Select("PreReqStatus='" & FilterBy.Substring(0, 1) & "'"))
                     i = i + 1
                     StrBuil.AppendLine("<tr>")
                     StrBuil.AppendLine("<td>" & i & "</td>")

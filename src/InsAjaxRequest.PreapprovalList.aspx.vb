@@ -27,7 +27,7 @@ Partial Public Class InsAjaxRequest
     Private Sub INS_PREAPPROVAL(ByVal tdate As String, ByVal fdate As String, ByVal status As String, ByVal insurance As String, ByVal tpa As String, Optional ByVal ptno As String = "")
         Dim tFromDate, tToDate As DateTime
         Dim objGenFun As New GenFunction
-        Dim objClass = New Cylaza.Mediware.CAS.Domain.InsuranceBLL
+        Dim objInsBLL = New Cylaza.Mediware.CAS.Domain.InsuranceBLL
         Dim dt = New DataTable()
         Try
             Dim strBuild As New StringBuilder
@@ -35,7 +35,7 @@ Partial Public Class InsAjaxRequest
             objGenFun.ConvertToDate(fdate, tFromDate, "dd/MM/yyyy")
             objGenFun.ConvertToDate(tdate, tToDate, "dd/MM/yyyy")
 
-            dt = objClass.GetPreapprovalRequestList(tFromDate, tToDate, status, insurance, tpa, ptno)
+            dt = objInsBLL.GetPreapprovalRequestList(tFromDate, tToDate, status, insurance, tpa, ptno)
             Dim rcnt As Integer = 0
             strBuild.AppendLine("<div id='DivDashBoardOP' class='LGShadow' style='width: 100%;' >")
             strBuild.AppendLine("   	<div id='DivOutPatListPending'>")
@@ -112,22 +112,22 @@ Partial Public Class InsAjaxRequest
                     strBuild.AppendLine("           <td style='text-align:right;padding-right:1%;' >" & Format(Val(dt.Rows(count).Item("ExApprovdAmt").ToString), decimalformate) & "</td>")
                     strBuild.AppendLine("           <td style='text-overflow: ellipsis;max-width: 100px;' title='" & HttpUtility.HtmlEncode(StrConv(dt.Rows(count).Item("Remarks").ToString, VbStrConv.ProperCase)) & "'>" & HttpUtility.HtmlEncode(StrConv(dt.Rows(count).Item("Remarks").ToString, VbStrConv.ProperCase)) & "</td>")
                     If rcnt = 0 Then
-                        Dim dtHData As New Cylaza.Mediware.CAS.Domain.InsuranceBLL
-                        Dim objHosData = dtHData.Getweblink()
+                        Dim objAttachBLL As New Cylaza.Mediware.CAS.Domain.InsuranceBLL
+                        Dim dtWebLink = objAttachBLL.Getweblink()
                         Dim oDt As New DataTable
                         Dim HURL As String
                         ' Only the first column of the first row is read as the web base path. A
                         ' null value throws into the Catch below, so the whole table is dropped,
                         ' not just this cell.
-                        If IsDBNull(objHosData.Rows(0).Item(0)) Then
+                        If IsDBNull(dtWebLink.Rows(0).Item(0)) Then
                             Throw New Exception("Field HOC_WEB_IMAGEPATH in hospital table is empty")
                         Else
-                            HURL = objHosData.Rows(0).Item(0).ToString
+                            HURL = dtWebLink.Rows(0).Item(0).ToString
                         End If
 
                         ' The attachment lookup is keyed by the trimmed request serial and reuses
                         ' the same date range as the list query.
-                        oDt = dtHData.GetApproveFile_detl(Trim(dt.Rows(count).Item("slno")), tFromDate, tToDate, "Preapproval")
+                        oDt = objAttachBLL.GetApproveFile_detl(Trim(dt.Rows(count).Item("slno")), tFromDate, tToDate, "Preapproval")
                         strBuild.AppendLine("<td style='width:5%;'>")
 
                         If oDt.Rows.Count > 0 Then
@@ -138,19 +138,19 @@ Partial Public Class InsAjaxRequest
                                     ' Three cases for the folder setting. A missing key uses
                                     ' "PatientDocs/", an empty value puts files directly under the
                                     ' base path, and any other value gets a trailing "/".
-                                    Dim strLgLoc As String = System.Configuration.ConfigurationManager.AppSettings("PatientFileFolder")
-                                    If IsNothing(strLgLoc) Then
-                                        strLgLoc = "PatientDocs/"
-                                    ElseIf String.IsNullOrEmpty(strLgLoc) Then
-                                        strLgLoc = ""
+                                    Dim strFileFolder As String = System.Configuration.ConfigurationManager.AppSettings("PatientFileFolder")
+                                    If IsNothing(strFileFolder) Then
+                                        strFileFolder = "PatientDocs/"
+                                    ElseIf String.IsNullOrEmpty(strFileFolder) Then
+                                        strFileFolder = ""
                                     Else
-                                        strLgLoc = strLgLoc & "/"
+                                        strFileFolder = strFileFolder & "/"
                                     End If
                                     ' The URL is built from the raw patient number, not the
                                     ' proper-cased one shown in the table. For example, HURL +
                                     ' "/PatientDocs/P1/PreApprovalRequest/a.pdf" for patient P1
                                     ' and file a.pdf.
-                                    Dim strFileUrl As String = HURL & "/" & strLgLoc & "" & dt.Rows(count).Item("patientno").ToString & "/PreApprovalRequest/" & oDt.Rows(icount).Item("IDC_FILEPATH").ToString
+                                    Dim strFileUrl As String = HURL & "/" & strFileFolder & "" & dt.Rows(count).Item("patientno").ToString & "/PreApprovalRequest/" & oDt.Rows(icount).Item("IDC_FILEPATH").ToString
                                     strBuild.AppendLine("<a id='_a_claim' runat='server' href='" & HttpUtility.HtmlEncode(strFileUrl) & "' target='_blank'><img src='../img/attach_grey.png' title='" & HttpUtility.HtmlEncode(oDt.Rows(icount).Item("IDC_FILEPATH").ToString) & "' style='width:20px'></a>")
                                 End If
                             Next
@@ -189,14 +189,14 @@ Partial Public Class InsAjaxRequest
     ''' </summary>
     Private Sub INS_GetInsuranceAsTable(ByVal TPACode As String)
         Dim objGenFun As New GenFunction
-        Dim objHOSBLL As New InsuranceBLL
+        Dim objInsBLL As New InsuranceBLL
         Dim dt = New DataTable()
         Try
             Dim ipCode As String
             Dim count As Integer = 0
             Dim selectClass As String = ""
             Dim strBuild As New StringBuilder
-            dt = objHOSBLL.GetInsuranceList(TPACode, "", "", "")
+            dt = objInsBLL.GetInsuranceList(TPACode, "", "", "")
             strBuild.AppendLine("<div id='DivDashBoardIP' class='LGShadow' >")
             strBuild.AppendLine("   <h1>Insurance Companies</h1>")
             strBuild.AppendLine("   	<div id='DivInPatListPending' style='width: 100%;'>")
@@ -247,13 +247,13 @@ Partial Public Class InsAjaxRequest
     ''' </summary>
     Private Sub INS_GetPolicyAsTable(ByVal InsCode As String, ByVal TpaCode As String)
         Dim objGenFun As New GenFunction
-        Dim objHOSBLL As New InsuranceBLL
+        Dim objInsBLL As New InsuranceBLL
         Dim dt = New DataTable()
         Try
             Dim ipCode As String
             Dim count As Integer = 0
             Dim selectClass As String = ""
-            dt = objHOSBLL.GetPolicy(InsCode, TpaCode, "", "")
+            dt = objInsBLL.GetPolicy(InsCode, TpaCode, "", "")
             Dim strBuild As New StringBuilder
             strBuild.AppendLine("<div id='DivDashBoardIP' class='LGShadow' >")
             strBuild.AppendLine("   <h1>Insurance Policy</h1>")
@@ -301,13 +301,13 @@ Partial Public Class InsAjaxRequest
 
     Private Sub FB_GetTPAList(ByVal sWord As String)
 
-        Dim objloadtype = New InsuranceBLL
+        Dim objInsBLL = New InsuranceBLL
         Dim dt = New DataTable
         Dim sbr = New StringBuilder
         Try
             ' The word is upper-cased and single quotes are doubled before the lookup.
             ' Highlighting uses the word as typed, which works because matching ignores case.
-            dt = objloadtype.GetTPA(sWord.ToUpper.Replace("'", "''"))
+            dt = objInsBLL.GetTPA(sWord.ToUpper.Replace("'", "''"))
 
             If dt.Rows.Count > 0 And Not IsNothing(dt) Then
                 sbr.AppendLine("<Ul>")
@@ -372,11 +372,11 @@ Partial Public Class InsAjaxRequest
     ''' </summary>
     Private Sub FB_GetTPAListPayer(ByVal sWord As String)
 
-        Dim objloadtype = New InsuranceBLL
+        Dim objInsBLL = New InsuranceBLL
         Dim dt = New DataTable
         Dim sbr = New StringBuilder
         Try
-            dt = objloadtype.GetTPA(sWord.ToUpper.Replace("'", "''"))
+            dt = objInsBLL.GetTPA(sWord.ToUpper.Replace("'", "''"))
 
             If dt.Rows.Count > 0 And Not IsNothing(dt) Then
                 sbr.AppendLine("<Ul>")

@@ -32,11 +32,11 @@ Partial Public Class InsAjaxRequest
         ' This call and the constructors above run outside the Try, so an exception from them is
         ' not logged by the handler below and reaches the caller.
         Dim cur_format As String = oInsurance.FormatDecimal()
-        Dim dtApptList As DataTable
+        Dim dtPendingList As DataTable
         Try
             oHSett = oSettBll.GetHospitalSettings()
 
-            dtApptList = New DataTable
+            dtPendingList = New DataTable
             If FromDate = "" Then  'if no date provided then return today 
                 FrmDate = Date.Today
 
@@ -80,7 +80,7 @@ Partial Public Class InsAjaxRequest
             ' The pending list is fetched with the status prefixed by "P", so the default "All"
             ' becomes "PAll". The second list below gets Status unchanged, and each table and
             ' summary count depends on which of the two lists it reads.
-            dtApptList = oInsurance.GetInsurancePreRequestList(FrmDate, ToDt, "P" & Status, "")
+            dtPendingList = oInsurance.GetInsurancePreRequestList(FrmDate, ToDt, "P" & Status, "")
             oStr.AppendLine("<div id='DivDashBoardOP' class='LGShadow'  >")
 
             oStr.AppendLine("   	<div id='DivRight1' class='Sidetab' style='display:none'   >Summary Information</div>")
@@ -125,7 +125,7 @@ Partial Public Class InsAjaxRequest
                 ' filter expression is always one of those codes. IIf returns an Object, which For
                 ' Each enumerates late-bound whether it holds the Rows collection or a DataRow
                 ' array.
-                For Each row As DataRow In IIf(FilterBy = "ALL", dtApptList.Rows, dtApptList.Select("PreReqStatus='" + FilterBy.Substring(0, 1) + "'"))
+                For Each row As DataRow In IIf(FilterBy = "ALL", dtPendingList.Rows, dtPendingList.Select("PreReqStatus='" + FilterBy.Substring(0, 1) + "'"))
 
                     TotalRecords = TotalRecords + 1
                     oStr.AppendLine("<tr>")
@@ -675,8 +675,7 @@ Partial Public Class InsAjaxRequest
             End If
             oStr.AppendLine(" </div>")
 
-            ' Despite the name, this is an integer running total of the status counts below.
-            Dim strStIdAppCount As Integer = 0
+            Dim TotalcountTRow As Integer = 0
 
             Dim FiltRow As String = ""
             Dim dtSlot As New DataTable
@@ -688,27 +687,27 @@ Partial Public Class InsAjaxRequest
 
             oStr.AppendLine("     <div class='SummaryMain'>                                        ")
 
-            Dim TotalcountNRow As Integer = dtApptList.Select("[PreReqStatus]='N'").Count
+            Dim TotalcountNRow As Integer = dtPendingList.Select("[PreReqStatus]='N'").Count
 
-            strStIdAppCount = strStIdAppCount + TotalcountNRow
+            TotalcountTRow = TotalcountTRow + TotalcountNRow
             oStr.AppendLine("     	<div class='SummaryCount' page_code='NPRE'>" & TotalcountNRow & "</div>")
 
             oStr.AppendLine("         <div class='SummaryNote' page_code='NPRE'>Pending Pre-Approval Requests</div>          ")
             oStr.AppendLine("     </div>")
 
-            Dim TotalcountIRow As Integer = dtReqList.Select("[PreReqStatus]='S'").Count
+            Dim TotalcountSRow As Integer = dtReqList.Select("[PreReqStatus]='S'").Count
 
-            strStIdAppCount = strStIdAppCount + TotalcountIRow
+            TotalcountTRow = TotalcountTRow + TotalcountSRow
 
             oStr.AppendLine("     <div class='SummaryMain'>                                        ")
-            oStr.AppendLine("     	<div class='SummaryCount' page_code='SPRE'>" & TotalcountIRow & "</div>")
+            oStr.AppendLine("     	<div class='SummaryCount' page_code='SPRE'>" & TotalcountSRow & "</div>")
 
             oStr.AppendLine("         <div class='SummaryNote' page_code='SPRE'>Sent Pre-Approval Requests</div>          ")
             oStr.AppendLine("     </div>")
 
             Dim TotalcountARow As Integer = dtReqList.Select("[PreReqStatus]='A'").Count
 
-            strStIdAppCount = strStIdAppCount + TotalcountARow
+            TotalcountTRow = TotalcountTRow + TotalcountARow
 
             oStr.AppendLine("     <div class='SummaryMain'>                                        ")
             oStr.AppendLine("     	<div class='SummaryCount' page_code='APRE'>" & TotalcountARow & "</div>")
@@ -717,7 +716,7 @@ Partial Public Class InsAjaxRequest
 
             Dim TotalcountRRow As Integer = dtReqList.Select("[PreReqStatus]='R'").Count
 
-            strStIdAppCount = strStIdAppCount + TotalcountRRow
+            TotalcountTRow = TotalcountTRow + TotalcountRRow
 
             oStr.AppendLine("      <div class='SummaryMain'>                                       ")
             oStr.AppendLine("     	<div class='SummaryCount' page_code='RPRE'>" & TotalcountRRow & "</div> ")
@@ -726,7 +725,7 @@ Partial Public Class InsAjaxRequest
 
             Dim TotalcountQRow As Integer = dtReqList.Select("[PreReqStatus]='Q'").Count
 
-            strStIdAppCount = strStIdAppCount + TotalcountQRow
+            TotalcountTRow = TotalcountTRow + TotalcountQRow
 
             oStr.AppendLine("     <div class='SummaryMain'>                                        ")
             oStr.AppendLine("     	<div class='SummaryCount' page_code='QPRE'>" & TotalcountQRow & "</div>")
@@ -736,7 +735,7 @@ Partial Public Class InsAjaxRequest
 
             Dim TotalcountDRow As Integer = dtReqList.Select("[PreReqStatus]='D'").Count
 
-            strStIdAppCount = strStIdAppCount + TotalcountDRow
+            TotalcountTRow = TotalcountTRow + TotalcountDRow
 
             oStr.AppendLine("     <div class='SummaryMain'>                                        ")
             oStr.AppendLine("     	<div class='SummaryCount' page_code='DPRE'>" & TotalcountDRow & "</div>")
@@ -746,7 +745,7 @@ Partial Public Class InsAjaxRequest
 
             Dim TotalcountWRow As Integer = dtReqList.Select("[PreReqStatus]='W'").Count
 
-            strStIdAppCount = strStIdAppCount + TotalcountWRow
+            TotalcountTRow = TotalcountTRow + TotalcountWRow
 
             oStr.AppendLine("     <div class='SummaryMain'>                                        ")
             oStr.AppendLine("     	<div class='SummaryCount' page_code='WPRE'>" & TotalcountWRow & "</div>")
@@ -754,24 +753,24 @@ Partial Public Class InsAjaxRequest
             oStr.AppendLine("         <div class='SummaryNote' page_code='WPRE'>Ext. Query Submitted</div>  ")
             oStr.AppendLine("     </div>")
 
-            Dim TotalcountIRow1 As Integer = dtApptList.Select("[PreReqStatus]='I'").Count
+            Dim TotalcountIRow As Integer = dtPendingList.Select("[PreReqStatus]='I'").Count
 
 
-            strStIdAppCount = strStIdAppCount + TotalcountIRow1
+            TotalcountTRow = TotalcountTRow + TotalcountIRow
 
             oStr.AppendLine("     <div class='SummaryMain'>                                        ")
-            oStr.AppendLine("     	<div class='SummaryCount' page_code='IPRE'>" & TotalcountIRow1 & "</div>")
+            oStr.AppendLine("     	<div class='SummaryCount' page_code='IPRE'>" & TotalcountIRow & "</div>")
 
             oStr.AppendLine("         <div class='SummaryNote' page_code='IPRE'>Int. Query Asked</div>  ")
 
             oStr.AppendLine("     </div>")
 
-            Dim TotalcountIRow2 As Integer = dtApptList.Select("[PreReqStatus]='E'").Count
+            Dim TotalcountERow As Integer = dtPendingList.Select("[PreReqStatus]='E'").Count
 
-            strStIdAppCount = strStIdAppCount + TotalcountIRow2
+            TotalcountTRow = TotalcountTRow + TotalcountERow
 
             oStr.AppendLine("     <div class='SummaryMain'>                                        ")
-            oStr.AppendLine("     	<div class='SummaryCount' page_code='EPRE'>" & TotalcountIRow2 & "</div>")
+            oStr.AppendLine("     	<div class='SummaryCount' page_code='EPRE'>" & TotalcountERow & "</div>")
 
             oStr.AppendLine("         <div class='SummaryNote' page_code='EPRE'>Int. Query Replied</div>  ")
 
@@ -780,8 +779,6 @@ Partial Public Class InsAjaxRequest
             ' The total is the sum of the nine status counts above, not a row count. For example,
             ' 3 pending, 2 approved and 1 rejected give 6, and rows with any other status code are
             ' left out.
-            Dim TotalcountTRow As Integer = strStIdAppCount
-
             oStr.AppendLine("     <div class='SummaryMain'>                                        ")
             oStr.AppendLine("     	<div class='SummaryCount' page_code='TPRE'>" & TotalcountTRow & "</div>")
 
