@@ -79,9 +79,7 @@ Partial Public Class InsAjaxRequest
                     strHTML.AppendLine("<td>" & HttpUtility.HtmlEncode(ESEclaimRow("PTNO")) & "</td>")
                     strHTML.AppendLine("<td>" & HttpUtility.HtmlEncode(ESEclaimRow("INVNO")) & "</td>")
 
-                    Dim objdate As String
-                    objdate = obj.GetDateString(ESEclaimRow("INVDATE"), "dd/MM/yyyy")
-                    strHTML.AppendLine("<td>" & objdate & "</td>")
+                    strHTML.AppendLine("<td>" & obj.GetDateString(ESEclaimRow("INVDATE"), "dd/MM/yyyy") & "</td>")
                     strHTML.AppendLine("<td align='right'>" & FormatNumber(CDbl(ESEclaimRow("AMT")), 2) & "</td>")
                     strHTML.AppendLine("</tr>")
 
@@ -174,13 +172,9 @@ Partial Public Class InsAjaxRequest
                     strHTML.AppendLine("<td align='right' style='width: 5%;'>" & FormatNumber(CDbl(ESEclaimRow("SUBAMT")), 2) & "</td>")
                     If (Not IsDBNull(ESEclaimRow("SDATE"))) Then
 
-                        Dim objdate As String
-                        objdate = obj.GetDateString(ESEclaimRow("SDATE"), "dd/MM/yyyy")
-                        strHTML.AppendLine("<td align='right' style='padding-right: 3%;width:7%;'>" & objdate & "</td>")
+                        strHTML.AppendLine("<td align='right' style='padding-right: 3%;width:7%;'>" & obj.GetDateString(ESEclaimRow("SDATE"), "dd/MM/yyyy") & "</td>")
                     Else
-                        Dim str As String
-                        str = ""
-                        strHTML.AppendLine("<td align='right' style='padding-right: 3%;width:7%;'>" & str & "</td>")
+                        strHTML.AppendLine("<td align='right' style='padding-right: 3%;width:7%;'></td>")
 
                     End If
 
@@ -219,7 +213,6 @@ Partial Public Class InsAjaxRequest
         Dim objSetngbll As Cylaza.Mediware.CAS.Domain.SettingsBLL
         Dim Fdate, Tdate As DateTime
         Dim val = 0
-        Dim ReSubmitStatus = ""
         Dim i As Integer = 0
         Dim resubstatus As Integer
         objSetngbll = New Cylaza.Mediware.CAS.Domain.SettingsBLL
@@ -271,9 +264,7 @@ Partial Public Class InsAjaxRequest
                     i = i + 1
                     Strhtml.AppendLine("<tr>")
                     Strhtml.AppendLine("<td align='center' style='width: 2%;'>" & i & "</td>")
-                    Dim submitDate As String
-                    submitDate = obj.GetDateString(ESEclaimRow("RESUBDATE"), "dd/MM/yyyy")
-                    Strhtml.AppendLine("<td style='padding-left: 1%;'>" & submitDate & "</td>")
+                    Strhtml.AppendLine("<td style='padding-left: 1%;'>" & obj.GetDateString(ESEclaimRow("RESUBDATE"), "dd/MM/yyyy") & "</td>")
                     Strhtml.AppendLine("<td align='right'>" & HttpUtility.HtmlEncode(ESEclaimRow("rem_no")) & "</td>")
                     Strhtml.AppendLine("<td></td>")
 
@@ -288,9 +279,7 @@ Partial Public Class InsAjaxRequest
                     Strhtml.AppendLine("<td></td>")
 
 
-                    ReSubmitStatus = "ReSubmitted"
-
-                    Strhtml.AppendLine("<td style='padding-right: 2%;'>" & ReSubmitStatus & "</td>")
+                    Strhtml.AppendLine("<td style='padding-right: 2%;'>ReSubmitted</td>")
 
 
                     Strhtml.AppendLine("</tr>")

@@ -83,8 +83,7 @@ Partial Class InsAjaxRequest
                 Sb.AppendLine("<td align='right'>" & FormatNumber(CDbl(r("PAIDAMT")), 2) & "</td>")
                 Sb.AppendLine("<td align='right'>" & FormatNumber(CDbl(r("REJ")), 2) & "</td>")
                 Sb.AppendLine("<td></td>")
-                Dim status As String = "ReSub"
-                Sb.AppendLine("<td>" & status & "</td>")
+                Sb.AppendLine("<td>ReSub</td>")
                 Sb.AppendLine("</tr>")
 
             Next
@@ -202,8 +201,8 @@ Partial Class InsAjaxRequest
         Dim sno As Integer = 0
         Dim ddb As New DoctorBLL
         Try
-            Dim temp As New DataTable
-            Dim dtipAt As New DataTable
+            Dim dt As New DataTable
+            Dim ld As New DataTable
 
             Dim FD As Date
             Dim TD As Date
@@ -216,11 +215,11 @@ Partial Class InsAjaxRequest
 
             gn.ConvertToDate(FromDate, FD, "dd/MM/yyyy")
             gn.ConvertToDate(ToDate, TD, "dd/MM/yyyy")
-            temp = Idb.GetUploadedFilesEcliam(FD, TD)
-            Dim rows As DataRow() = temp.Select("FSTATUS<>'1'")
+            dt = Idb.GetUploadedFilesEcliam(FD, TD)
+            Dim rows As DataRow() = dt.Select("FSTATUS<>'1'")
             ' Guarded for the same reason as the other lists: CopyToDataTable throws when no row
             ' matches.
-            If rows.Length > 0 Then dtipAt = rows.CopyToDataTable
+            If rows.Length > 0 Then ld = rows.CopyToDataTable
 
             Sb.AppendLine("   	<div id='DivEclaimUpload' style='width:98%;margin-top: -1%' class='LGShadow LGBorder' >")
             Sb.AppendLine("  <table width='100%' border='0' cellspacing='0' cellpadding='4' class='CommonTable dataTable ' id='tblfilesDetails'>  ")
@@ -238,17 +237,17 @@ Partial Class InsAjaxRequest
             Sb.AppendLine("        <td align='right'><b>No Of Claims</b></td>")
             Sb.AppendLine("        <td>&nbsp;&nbsp;</td>")
             Sb.AppendLine("      </tr>                ")
-            For Each rip As DataRow In dtipAt.Select
+            For Each r As DataRow In ld.Select
                 sno += 1
                 Sb.AppendLine("<td>" & sno & "</td>")
-                Dim sdate As String = gn.GetDateString(rip("SUBDATE"), "dd/MM/yyyy")
+                Dim sdate As String = gn.GetDateString(r("SUBDATE"), "dd/MM/yyyy")
                 Sb.AppendLine("<td>" & sdate & "</td>")
-                Sb.AppendLine("<td>" & HttpUtility.HtmlEncode(rip("rem_no")) & "</td>")
-                Sb.AppendLine("<td >" & HttpUtility.HtmlEncode(rip("FILENAME")) & "</td>")
-                Sb.AppendLine("<td align='right'>" & FormatNumber(CDbl(rip("NETAMT")), 2) & "</td>")
-                Sb.AppendLine("<td align='right'>" & FormatNumber(CDbl(rip("PAIDAMT")), 2) & "</td>")
-                Sb.AppendLine("<td align='right'>" & FormatNumber(CDbl(rip("REJ")), 2) & "</td>")
-                Sb.AppendLine("<td align='right'>" & HttpUtility.HtmlEncode(rip("REC_COUNT")) & "</td>")
+                Sb.AppendLine("<td>" & HttpUtility.HtmlEncode(r("rem_no")) & "</td>")
+                Sb.AppendLine("<td >" & HttpUtility.HtmlEncode(r("FILENAME")) & "</td>")
+                Sb.AppendLine("<td align='right'>" & FormatNumber(CDbl(r("NETAMT")), 2) & "</td>")
+                Sb.AppendLine("<td align='right'>" & FormatNumber(CDbl(r("PAIDAMT")), 2) & "</td>")
+                Sb.AppendLine("<td align='right'>" & FormatNumber(CDbl(r("REJ")), 2) & "</td>")
+                Sb.AppendLine("<td align='right'>" & HttpUtility.HtmlEncode(r("REC_COUNT")) & "</td>")
                 Sb.AppendLine("<td></td>")
                 Sb.AppendLine("</tr>")
 

@@ -45,14 +45,14 @@ Partial Class InsAjaxRequest
         If FromDate = "" Then
             FromDatetime = Date.Today
             Dim dtInsurance As DataTable = ObjInsuranceBLL.GetInsurancePeriodRange()
-            Dim rangedate As String
+            Dim rangeDays As String
             ' The period range is applied only when a row exists and INC_PERIODRANGE is not null.
             ' Otherwise the start date stays today.
             If (dtInsurance.Rows.Count > 0 Or dtInsurance.Rows.Count <> 0) AndAlso IsDBNull(dtInsurance.Rows(0).Item("INC_PERIODRANGE")) = False Then
-                rangedate = IIf(IsDBNull(dtInsurance.Rows(0).Item("INC_PERIODRANGE")), "", dtInsurance.Rows(0).Item("INC_PERIODRANGE"))
+                rangeDays = IIf(IsDBNull(dtInsurance.Rows(0).Item("INC_PERIODRANGE")), "", dtInsurance.Rows(0).Item("INC_PERIODRANGE"))
                 ' The start goes back the range in days from today on any day of the month, e.g.
                 ' the 20th with a range of 7 gives the 13th.
-                FromDatetime = FromDatetime.AddDays(-CDbl(rangedate))
+                FromDatetime = FromDatetime.AddDays(-CDbl(rangeDays))
             End If
         Else
             ' A FromDate that does not parse as dd/MM/yyyy falls back to today.
@@ -143,9 +143,9 @@ Partial Class InsAjaxRequest
         dt_billdetails = _dtvdataview.ToTable()
 
 
-        Dim t_DoctorFee As String, t_Credit As String
+        Dim t_DoctorFee As String, creditFormat As String
         ' Format string applied to every amount cell.
-        t_Credit = ObjInsuranceBLL.FormatDecimal()
+        creditFormat = ObjInsuranceBLL.FormatDecimal()
 
         Try
             objhospset = objSettingBLL.GetHospitalSettings()
@@ -246,7 +246,7 @@ Partial Class InsAjaxRequest
 
                     strbuild.AppendLine("<td style='text-align:right'>")
                     ' Val turns a non-numeric or empty credit value into 0 before formatting.
-                    strbuild.AppendLine(Format(Val(dr("credit")), t_Credit))
+                    strbuild.AppendLine(Format(Val(dr("credit")), creditFormat))
                     strbuild.AppendLine("</td>")
 
 
@@ -372,7 +372,7 @@ Partial Class InsAjaxRequest
                         strbuild.AppendLine("<td style='width:5px'></td>")
 
                         strbuild.AppendLine("<td style='text-align:right'>")
-                        strbuild.AppendLine(Format(Val(dr("credit")), t_Credit))
+                        strbuild.AppendLine(Format(Val(dr("credit")), creditFormat))
                         strbuild.AppendLine("</td>")
 
 
@@ -406,8 +406,8 @@ Partial Class InsAjaxRequest
                 strbuild.AppendLine("    </div>")
             End If
             strbuild.AppendLine(" </div>")
-            Dim _Reimpending As Integer = 0
-            Dim dtmum As Integer
+            Dim _TotalRequests As Integer = 0
+            Dim statusCount As Integer
             Dim _Numarray As String = ""
             Dim _DivSumm As New DataTable
 
@@ -419,32 +419,32 @@ Partial Class InsAjaxRequest
             strbuild.AppendLine("     <div class='SummaryMain'>                                        ")
             ' Request counts come from the first table, filtered by bill number here. The C and A
             ' counts come from the second table. All counts ignore FilterBy.
-            dtmum = (From rows In dt_billdetails.Select("[reimb_status]='R'" & IIf(bill_no = "", "", " and billno='" & FilterLiteral(bill_no) & "'")) Select rows.Item(0)).Count
-            _Reimpending = _Reimpending + dtmum
-            strbuild.AppendLine("     " & vbTab & "<div class='SummaryCount' page_code='R'>" & dtmum & "</div>")
+            statusCount = (From rows In dt_billdetails.Select("[reimb_status]='R'" & IIf(bill_no = "", "", " and billno='" & FilterLiteral(bill_no) & "'")) Select rows.Item(0)).Count
+            _TotalRequests = _TotalRequests + statusCount
+            strbuild.AppendLine("     " & vbTab & "<div class='SummaryCount' page_code='R'>" & statusCount & "</div>")
             strbuild.AppendLine("         <div class='SummaryNote' page_code='R'>Requests</div>          ")
             strbuild.AppendLine("     </div>")
 
             'Claimed Reimb
-            dtmum = (From rows In dt_billdetails_comp.Select("[reimb_status]='C'" & IIf(bill_no = "", "", " and billno='" & FilterLiteral(bill_no) & "'")) Select rows.Item(0)).Count
-            _Reimpending = _Reimpending + dtmum
+            statusCount = (From rows In dt_billdetails_comp.Select("[reimb_status]='C'" & IIf(bill_no = "", "", " and billno='" & FilterLiteral(bill_no) & "'")) Select rows.Item(0)).Count
+            _TotalRequests = _TotalRequests + statusCount
             strbuild.AppendLine("     <div class='SummaryMain'>                                        ")
-            strbuild.AppendLine("     " & vbTab & "<div class='SummaryCount' page_code='C'>" & dtmum & "</div>")
+            strbuild.AppendLine("     " & vbTab & "<div class='SummaryCount' page_code='C'>" & statusCount & "</div>")
             strbuild.AppendLine("         <div class='SummaryNote' page_code='C'>Processed</div>          ")
             strbuild.AppendLine("     </div>")
 
             'Received Reimb
-            dtmum = (From rows In dt_billdetails_comp.Select("[reimb_status]='A'" & IIf(bill_no = "", "", " and billno='" & FilterLiteral(bill_no) & "'")) Select rows.Item(0)).Count
-            _Reimpending = _Reimpending + dtmum
+            statusCount = (From rows In dt_billdetails_comp.Select("[reimb_status]='A'" & IIf(bill_no = "", "", " and billno='" & FilterLiteral(bill_no) & "'")) Select rows.Item(0)).Count
+            _TotalRequests = _TotalRequests + statusCount
             strbuild.AppendLine("     <div class='SummaryMain'>                                        ")
-            strbuild.AppendLine("     " & vbTab & "<div class='SummaryCount' page_code='A'>" & dtmum & "</div>")
+            strbuild.AppendLine("     " & vbTab & "<div class='SummaryCount' page_code='A'>" & statusCount & "</div>")
             strbuild.AppendLine("         <div class='SummaryNote' page_code='A'>Acknowledged</div>        ")
             strbuild.AppendLine("     </div>")
 
             strbuild.AppendLine("     <div class='SummaryMain'>                                        ")
             ' The total is the sum of the three counts shown, e.g. 3 requests, 2 processed and 1
             ' acknowledged give 6. Y rows are not counted.
-            strbuild.AppendLine("     " & vbTab & "<div class='SummaryCount' page_code='TPRE'>" & _Reimpending & "</div>")
+            strbuild.AppendLine("     " & vbTab & "<div class='SummaryCount' page_code='TPRE'>" & _TotalRequests & "</div>")
             strbuild.AppendLine("         <div class='SummaryNote' page_code='TPRE'><b class='DocName'>Total Requests</b></div>  ")
             strbuild.AppendLine("     </div>")
 
