@@ -338,7 +338,7 @@ Partial Public Class InsAjaxRequest
             ' An empty date becomes today, formatted as dd/MM/yyyy so the parse below reads it.
             If Fdate = "" Then Fdate = Format(Date.Now, "dd/MM/yyyy")
             If Tdate = "" Then Tdate = Format(Date.Now, "dd/MM/yyyy")
-            Call _GenFun.ConvertToDate(Fdate, StartDate, "dd/MM/yyyy")
+            StartDate = Date.ParseExact(Fdate, "dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
             Call _GenFun.ConvertToDate(Tdate, EndDate, "dd/MM/yyyy")
 
             ' A reversed range is raised here. The catch below only logs it, so none of the

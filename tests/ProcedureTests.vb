@@ -13,6 +13,7 @@ Public Class ProcedureTests
     <Fact>
     Public Sub DashboardLogsAReversedRangeAndWritesNothing()
         Assert.Equal("", Ask("INS_DASHBOARD", "Fdate=31/03/2024", "Tdate=01/03/2024"))
+        Assert.Equal("", Ask("INS_DASHBOARD", "Fdate=32/03/2024", "Tdate=31/03/2024"))
         Assert.Contains("From Date cannot be greater than To Date", File.ReadAllText(Environment.GetEnvironmentVariable("INS_LOG")))
     End Sub
 
